@@ -6,6 +6,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Runtime
 Imports System.Runtime.InteropServices
 Imports C3DDLL.C3DDLL
+Imports C3DDLL.C3DDLL.DLLC3DDLLCommands
 
 ''' <summary>
 ''' Lists the drawing's alignments with their station ranges and writes a complementary

@@ -310,12 +310,9 @@ Namespace C3DDLL
                 oApp = Application.AcadApplication
 
 
-                ' GetTypeFromCLSID returns a type even for an unregistered CLSID. CreateInstance
-                ' then throws, and the Catch returns False with no message instead of reaching the
-                ' Nothing check.
-                Dim typ As Type = Type.GetTypeFromCLSID(New Guid("E933000F-0068-4186-8DF9-3D5372B7DC57"))
-
-                g_oCivilApp = Activator.CreateInstance(typ)
+                ' The host hands out the Civil application by its ProgID. An unregistered ProgID
+                ' throws, and the Catch returns False with no message.
+                g_oCivilApp = oApp.GetInterfaceObject(sAppName)
 
                 If g_oCivilApp Is Nothing Then
                     MsgBox("Error creating AeccXUiLand.AeccApplication.10.4, exit.")

@@ -138,11 +138,11 @@ Public Module General
     ''' </summary>
     Public Sub OpenFileByDefaultBrowser(ByVal fileName As String)
         'Create excel object
-        Dim excelApp As New Excel.Application
+        Dim excelApp As New Microsoft.Office.Interop.Excel.Application
         'Visible
         excelApp.Visible = True
         'Open workbook
-        Dim excelWBook As Excel.Workbook = excelApp.Workbooks.Open(fileName)
+        Dim excelWBook As Microsoft.Office.Interop.Excel.Workbook = excelApp.Workbooks.Open(fileName)
     End Sub
 
 End Module

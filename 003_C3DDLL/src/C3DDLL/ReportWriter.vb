@@ -182,11 +182,11 @@ Namespace C3DDLL
                 Dim targetPath As String
                 Dim currentAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
                 targetPath = currentAssembly.Location
-                targetPath = targetPath.Substring(0, targetPath.LastIndexOf("\"))
+                targetPath = targetPath.Substring(0, targetPath.LastIndexOf(IO.Path.DirectorySeparatorChar))
                 Dim logoTipoPath As String
                 Dim logoHeight As Double
                 Dim logoWidth As Double
-                Dim logoPict As stdole.Picture
+                Dim logoPict As Object
 
                 logoTipoPath = targetPath + "/logotipo.jpg"
                 If System.IO.File.Exists(logoTipoPath) Then

@@ -1,0 +1,2 @@
+Namespace DummyScripting
+End Namespace
