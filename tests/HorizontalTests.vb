@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Xunit
 
 Public Class HorizontalTests
@@ -16,6 +17,30 @@ Public Class HorizontalTests
         Assert.Equal("1250", pi1(4))
         Assert.Equal("12+10.000", pi1(9))
         Assert.Equal("FIM", rows(eixo + 10)(0))
+    End Sub
+
+End Class
+
+Public Class HorizontalRangeTests
+
+    <Fact>
+    Public Sub StartBeyondEndIsRefusedAndOnlyCheckedRowsAreWritten()
+        Dim folder As String = OpenDrawing("drawing.xml")
+        Dim startText As String = Nothing
+        RunCommand("HORIZONTAL", Sub(f)
+                                     Dim list = Control(Of ListView)(f, "ListView")
+                                     list.Items(1).Selected = True
+                                     Control(Of TextBox)(f, "StartStaEdit").Text = "70+10.000"
+                                     Handle(f, "StartStaEdit_LostFocus")
+                                     startText = Control(Of TextBox)(f, "StartStaEdit").Text
+                                     list.Items(0).Checked = False
+                                     Click(f, "ExecuteButton")
+                                 End Sub)
+        Assert.Contains("The StartStation Value is out of range", Messages)
+        Assert.Equal("0+0.000", startText)
+        Dim rows = ReadReport(IO.Path.Combine(folder, "RelAlinhamentoHorizontal.xls"))
+        Assert.Contains(rows, Function(r) r(0) = "Alinhamento: Eixo Principal")
+        Assert.DoesNotContain(rows, Function(r) r(0) = "Alinhamento: Acesso")
     End Sub
 
 End Class
