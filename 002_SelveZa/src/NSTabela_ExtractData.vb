@@ -41,8 +41,8 @@ Friend Class NSTabela_ExtractData
 
     Private Shared Function FormatCoordSettings(ByVal dDis As Double) As String
         Dim sCoord As String
-        Dim oCoordSettings As AeccSettingsCoordinate = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.CoordinateSettings
-        sCoord = ReportFormat.FormatDistance(dDis, oCoordSettings.Unit.Value, oCoordSettings.Precision.Value, _
+        Dim oCoordSettings As AeccSettingsCoordinate = DLLC3DDLLApp.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.CoordinateSettings
+        sCoord = Formata.FormatDistance(dDis, oCoordSettings.Unit.Value, oCoordSettings.Precision.Value, _
                                              oCoordSettings.Rounding.Value, oCoordSettings.Sign.Value, True)
         Return sCoord
     End Function
@@ -53,17 +53,17 @@ Friend Class NSTabela_ExtractData
     ''' </summary>
     Public Shared Function FormatDistSettings(ByVal dDis As Double, ByRef dDisRounded As Double, ByVal precisao As Integer) As String
         Dim sDistance As String
-        Dim oDistSettings As IAeccSettingsDistance = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DistanceSettings
-        dDisRounded = ReportFormat.RoundDouble(dDis, 2, oDistSettings.Rounding.Value)
-        sDistance = ReportFormat.FormatDistance(dDis, oDistSettings.Unit.Value, precisao, _
+        Dim oDistSettings As IAeccSettingsDistance = DLLC3DDLLApp.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DistanceSettings
+        dDisRounded = Formata.RoundDouble(dDis, 2, oDistSettings.Rounding.Value)
+        sDistance = Formata.FormatDistance(dDis, oDistSettings.Unit.Value, precisao, _
                                                 oDistSettings.Rounding.Value, oDistSettings.Sign.Value, True)
         Return sDistance
     End Function
 
     Private Shared Function FormatDirSettings(ByVal dDirection As Double) As String
         Dim sDirection As String
-        Dim oDirSettings As AeccSettingsDirection = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DirectionSettings
-        sDirection = ReportFormat.FormatDirection(dDirection, oDirSettings.Unit.Value, oDirSettings.Precision.Value, _
+        Dim oDirSettings As AeccSettingsDirection = DLLC3DDLLApp.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DirectionSettings
+        sDirection = Formata.FormatDirection(dDirection, oDirSettings.Unit.Value, oDirSettings.Precision.Value, _
                                                   oDirSettings.Rounding.Value, oDirSettings.Format.Value, _
                                                   oDirSettings.Direction.Value, oDirSettings.Capitalization.Value, _
                                                   oDirSettings.Sign.Value, oDirSettings.MeasurementType.Value, _
@@ -73,9 +73,9 @@ Friend Class NSTabela_ExtractData
 
     Public Shared Function FormatElevSettings(ByVal dElev As Double, ByRef dElevRounded As Double, ByRef precisao As Integer) As String
         Dim sElevation As String
-        Dim oElevSettings As AeccSettingsElevation = ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.ElevationSettings
-        dElevRounded = ReportFormat.RoundDouble(dElev, precisao, oElevSettings.Rounding.Value)
-        sElevation = ReportFormat.FormatDistance(dElev, oElevSettings.Unit.Value, precisao, _
+        Dim oElevSettings As AeccSettingsElevation = DLLC3DDLLApp.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.ElevationSettings
+        dElevRounded = Formata.RoundDouble(dElev, precisao, oElevSettings.Rounding.Value)
+        sElevation = Formata.FormatDistance(dElev, oElevSettings.Unit.Value, precisao, _
                                                  oElevSettings.Rounding.Value, oElevSettings.Sign.Value, True)
         Return sElevation
     End Function
@@ -107,7 +107,7 @@ Friend Class NSTabela_ExtractData
         End If
 
         Dim oDistanceSettings As IAeccSettingsDistance = _
-            ReportApplication.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DistanceSettings
+            DLLC3DDLLApp.AeccXRoadwayDatabase.Settings.SectionSettings.AmbientSettings.DistanceSettings
 
         ' This clears the same instance that SlopeStakeData returns, so a caller holding it sees
         ' it emptied.
@@ -480,7 +480,7 @@ Friend Class NSTabela_ExtractData
 
 
     Public Shared Function ExtractAzimutes(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double) As Boolean
-        Dim oDistanceSettings As AeccSettingsStation = ReportApplication.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
+        Dim oDistanceSettings As AeccSettingsStation = DLLC3DDLLApp.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
         ' The tolerance is 10 to the minus station precision, so precision 2 gives 0.01.
         Dim oDistanceTolerance As Double = Math.Pow(10, (0 - oDistanceSettings.Precision.Value))
 
@@ -500,11 +500,9 @@ Friend Class NSTabela_ExtractData
                     estacaDados.estacaS = oStation
                     estacaDados.norteS = FormatCoordSettings(northingLocated)
                     estacaDados.esteS = FormatCoordSettings(eastingLocated)
-                    ' π/2 − angle converts an angle counterclockwise from east into an azimuth
-                    ' clockwise from north, so 30° becomes 60°. The result is not wrapped here,
-                    ' and an input above π/2 gives a negative value.
-                    estacaDados.azimuteS = FormatDirSettings(Math.PI / 2 - locatedDirAngle)
-                    estacaDados.azimute = Math.PI / 2 - locatedDirAngle
+                    ' The host gives the direction as an azimuth, clockwise from north.
+                    estacaDados.azimuteS = FormatDirSettings(locatedDirAngle)
+                    estacaDados.azimute = locatedDirAngle
                     estacaDados.norte = northingLocated
                     estacaDados.este = eastingLocated
 
@@ -866,7 +864,7 @@ Friend Class NSTabela_ExtractData
         Dim sAngle As String
         If eAngleType = StakeAngleType.DIRECTION Then
             Dim dDirection As Double = ReportUtilities.CalcDirRad(OccupiedPt.Northing, OccupiedPt.Easting, dPtNorthing, dPtEasting)
-            ' 2 * Atan(1) is π/2, the same azimuth conversion as in ExtractAzimutes.
+            ' 2 * Atan(1) is π/2: the azimuth of a direction counterclockwise from east.
             sAngle = FormatDirSettings(2 * Math.Atan(1) - dDirection)
         Else
             Dim dAngle As Double = Calc3PointAngle(OccupiedPt.Northing, OccupiedPt.Easting, _
@@ -904,15 +902,15 @@ Friend Class NSTabela_ExtractData
             ElseIf anType = StakeAngleType.DEFLECT_MINUS Then
                 dAngle = -dStakeDir - dBackDir
             End If
-            dAngle = ReportFormat.AdjustAngle2PI(dAngle)
+            dAngle = Formata.AdjustAngle2PI(dAngle)
         End If
         Return dAngle
     End Function
 
     Private Shared Function FormatAngleSettings(ByVal dAngle As Double) As String
         Dim sAngle As String
-        Dim oAngleSettings As AeccSettingsAngle = ReportApplication.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.AngleSettings
-        sAngle = ReportFormat.FormatAngle(dAngle, oAngleSettings.Unit.Value, oAngleSettings.Precision.Value, _
+        Dim oAngleSettings As AeccSettingsAngle = DLLC3DDLLApp.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.AngleSettings
+        sAngle = Formata.FormatAngle(dAngle, oAngleSettings.Unit.Value, oAngleSettings.Precision.Value, _
                                           oAngleSettings.Rounding.Value, oAngleSettings.Format.Value, oAngleSettings.Sign.Value)
         Return sAngle
     End Function
@@ -929,7 +927,7 @@ Friend Class NSTabela_ExtractData
 
 
         ealignmentStations = oBaseline.Profile.Alignment.GetStations(Autodesk.AECC.Interop.Land.AeccStationType.aeccAll)
-        Dim oStationSettings As AeccSettingsStation = ReportApplication.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
+        Dim oStationSettings As AeccSettingsStation = DLLC3DDLLApp.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
 
         linhaPNH = 0
         ' VB upper bounds are inclusive, so this allows Count*2+1 rows, and each alignment station

@@ -42,7 +42,7 @@ Partial Friend Class ReportForm_NotasServico
         Dim bNoAlignment, bNoLineGrp, bNoLine, bNoLink As Integer
         bNoAlignment = 0 : bNoLineGrp = 0 : bNoLine = 0 : bNoLink = 0
         Try
-            If (ReportApplication.AeccXRoadwayDocument.Corridors.Count < 1) Then
+            If (DLLC3DDLLApp.AeccXRoadwayDocument.Corridors.Count < 1) Then
                 bNoCorridor = True
                 GoTo ExitLabel
             End If
@@ -50,7 +50,7 @@ Partial Friend Class ReportForm_NotasServico
             ' create CCorridor object with sorted baselines and add it to the sorted list of corridors.
             m_Corridors.Clear()
             Dim iCorridors As AeccCorridors
-            iCorridors = ReportApplication.AeccXRoadwayDocument.Corridors
+            iCorridors = DLLC3DDLLApp.AeccXRoadwayDocument.Corridors
             For Each oCorridor As IAeccCorridor In iCorridors
                 ' Corridors are keyed by name; a later corridor whose name is already present is
                 ' skipped along with its counts.
@@ -82,7 +82,7 @@ ExitLabel:
         Dim bExit As Boolean = False
         'msgs.
         If (bNoCorridor) Then
-            Dim sMsg As String = String.Format(My.Resources.LocalizedStrings.Msg_No_Corridors_In_Drawing, ReportApplication.AeccXDocument.Name)
+            Dim sMsg As String = String.Format(My.Resources.LocalizedStrings.Msg_No_Corridors_In_Drawing, DLLC3DDLLApp.AeccXDocument.Name)
             ReportUtilities.ACADMsgBox(sMsg, Nothing, MsgBoxStyle.OkOnly)
         ElseIf (bNoAlignment < 1) Then
             ReportUtilities.ACADMsgBox(My.Resources.LocalizedStrings.NotasServico_Msg_NoAlignment, Nothing, MsgBoxStyle.OkOnly)
@@ -208,7 +208,7 @@ ExitLabel:
             ' Link codes come from every subassembly in the document, not only those on this
             ' baseline; FilterLinkCode narrows them later. The count adds every code occurrence,
             ' duplicates included.
-            For Each iSubAssembly In ReportApplication.AeccXRoadwayDocument.Subassemblies
+            For Each iSubAssembly In DLLC3DDLLApp.AeccXRoadwayDocument.Subassemblies
                 iAeccLinks = iSubAssembly.Links()
                 For Each iAeccLink In iAeccLinks
                     iCount = iAeccLink.RoadwayCodes().Count
@@ -456,7 +456,7 @@ Label_NullReturn:
             Return Nothing
         End If
         Dim iCorridor As AeccCorridor
-        For Each iCorridor In ReportApplication.AeccXRoadwayDocument.Corridors
+        For Each iCorridor In DLLC3DDLLApp.AeccXRoadwayDocument.Corridors
             ' The picked entity is matched to the COM corridor by comparing its COM ObjectID with
             ' the managed id's OldIdPtr as Int32. No match leaves oCorridor as Nothing.
             If (iCorridor.ObjectID = oPromptEntityResult.ObjectId.OldIdPtr.ToInt32()) Then
@@ -849,7 +849,7 @@ Label_NullReturn:
 
     End Sub
     Private Sub openHelp()
-        ReportApplication.InvokeHelp("IDH_AECC_REPORTS_CREATE_SLOPE_GRADE_REPORT")
+        DLLC3DDLLApp.InvokeHelp("IDH_AECC_REPORTS_CREATE_SLOPE_GRADE_REPORT")
     End Sub
 
     Private Sub Button_Delete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button_Delete.Click
