@@ -27,10 +27,11 @@ Public Module Harness
         Return folder
     End Function
 
-    ''' <summary>Runs a command method by its CommandMethod name; a form it opens is handed to act.</summary>
-    Public Sub RunCommand(ByVal name As String, ByVal act As Action(Of Form))
+    ''' <summary>Runs a command method by its CommandMethod name (of C3DDLL's commands unless another
+    ''' class is given); a form it opens is handed to act.</summary>
+    Public Sub RunCommand(ByVal name As String, ByVal act As Action(Of Form), Optional ByVal commands As Type = Nothing)
         Pending = act
-        Dim m As MethodInfo = GetType(Global.C3DDLL.C3DDLL.DLLC3DDLLCommands).GetMethods().First(
+        Dim m As MethodInfo = If(commands, GetType(Global.C3DDLL.C3DDLL.DLLC3DDLLCommands)).GetMethods().First(
             Function(x) x.GetCustomAttribute(Of Autodesk.AutoCAD.Runtime.CommandMethodAttribute)()?.GlobalName = name)
         m.Invoke(Nothing, Nothing)
     End Sub

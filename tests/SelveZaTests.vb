@@ -1,0 +1,39 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+Public Class SelveZaTests
+
+    <Fact>
+    Public Sub CreateWritesPerStationTheAxisAndTheCodedPoints()
+        Dim folder As String = OpenDrawing("selveza.xml")
+        Call New Global.C3DDLL.C3DDLL.DLLC3DDLLApp().Initialize()
+        RunCommand("SELVEZA", Sub(f)
+                                  Click(f, "Button_AddLink")
+                                  Click(f, "Button_AddLink")
+                                  Click(f, "Button_CreateReport")
+                              End Sub, GetType(Global.SelveZa.SelveZaCommands))
+        Assert.Equal({"Este código já foi adicionado para este corredor e alinhamento."}, Messages)
+        Dim html As String = IO.File.ReadAllText(IO.Path.Combine(folder, "NotasServico.html"))
+        Assert.Contains("Corredor Eixo 0+0.000 9+11.416", html)
+        Dim rows = Regex.Matches(html, "<tr>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)().Select(
+            Function(r) Regex.Matches(r.Value, "<td[^>]*>(.*?)</td>").Cast(Of Match)().Select(
+                Function(c) Net.WebUtility.HtmlDecode(c.Groups(1).Value).Trim()).ToArray()).ToArray()
+        ' Five sample lines, 0 to 80. At 40, mid vertical curve (20 to 60, PVI 103 at 40, grades
+        ' +5% and -2.5%): 102 + 1 - 0.075 * 400 / 80 = 102.625; ground 100 + 0.01 * 40; the Top
+        ' links end 3.5 m each side, 0.07 m lower.
+        Assert.Equal(8, rows.Length)
+        Assert.Equal({"-3.500", "102.555", "-2.00", "2+0.000", "", "", "0°00'00""", "1040", "1000",
+                      "102.625", "100.400", "2.225", "3.500", "102.555", "-2.00"}, rows(5))
+        Assert.Equal({"PCV", "PTV"}, {rows(4)(5), rows(6)(5)})
+        Assert.Equal({"4+0.000", "PC", "1080", "102.000", "100.800", "1.200"}, {rows(7)(3), rows(7)(4), rows(7)(7), rows(7)(9), rows(7)(10), rows(7)(11)})
+    End Sub
+
+    <Fact>
+    Public Sub DrawingWithoutCorridorsGivesTheCommandsMessage()
+        OpenDrawing("drawing.xml")
+        Call New Global.C3DDLL.C3DDLL.DLLC3DDLLApp().Initialize()
+        RunCommand("SELVEZA", Nothing, GetType(Global.SelveZa.SelveZaCommands))
+        Assert.Equal({"O desenho sample-drawing.dwg não contém corredores."}, Messages)
+    End Sub
+
+End Class
