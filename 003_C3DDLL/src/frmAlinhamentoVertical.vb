@@ -194,7 +194,7 @@ Public Class frmAlinhamentoVertical
         RoundedStr = oAlignment.GetStationStringWithEquations(rawVal)
         ' Round-trips the value through its equation-aware station string, so the result is the
         ' value as displayed.
-        GetRoundedStationVal = General.GetRawStation(RoundedStr)
+        GetRoundedStationVal = valorEstacaV(RoundedStr, g_oProfile)
     End Function
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
@@ -240,7 +240,7 @@ Public Class frmAlinhamentoVertical
             End If
 
             Try
-                DblVal = General.GetRawStation(EndStaEdit.Text)
+                DblVal = valorEstacaV(EndStaEdit.Text, g_oProfile)
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 DblVal = g_EndStation
@@ -316,7 +316,7 @@ Public Class frmAlinhamentoVertical
             End If
 
             Try
-                DblVal = General.GetRawStation(StartStaEdit.Text)
+                DblVal = valorEstacaV(StartStaEdit.Text, g_oProfile)
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 DblVal = g_StartStation
@@ -502,12 +502,12 @@ Public Class frmAlinhamentoVertical
         StartStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems.Item(0).SubItems(nStationEndIndex).Text
 
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
-
         ' The chosen profile is kept for the LostFocus checks, which compare typed stations with
         ' this profile's range.
         g_oProfile = g_profileArr(ListView.SelectedItems.Item(0).Index)
+
+        g_StartStation = valorEstacaV(StartStaEdit.Text, g_oProfile)
+        g_EndStation = valorEstacaV(EndStaEdit.Text, g_oProfile)
     End Sub
 
     Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click

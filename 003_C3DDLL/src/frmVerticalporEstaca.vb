@@ -239,7 +239,7 @@ Public Class frmVerticalporEstaca
     ''' </summary>
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AECC.AeccAlignment) As Double
         ' Get equation corrected station value in main unit ' 
-        GetRoundedStationVal = General.GetRawStation(Util.formataEstacaExibeVerticalPorEstaca(oAlignment, rawVal))
+        GetRoundedStationVal = valorEstacaV(Util.formataEstacaExibeVerticalPorEstaca(oAlignment, rawVal), g_oProfile)
     End Function
     Private Sub HelpButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles HelpButton.Click
 
@@ -295,7 +295,7 @@ Public Class frmVerticalporEstaca
             Try
                 ' Only an AutoCAD runtime exception here restores the last accepted end station.
                 ' Other exceptions are not caught in this method.
-                inputStation = General.GetRawStation(EndStaEdit.Text)
+                inputStation = valorEstacaV(EndStaEdit.Text, g_oProfile)
             Catch ex As AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 inputStation = g_EndStation
@@ -373,7 +373,7 @@ Public Class frmVerticalporEstaca
                 Dim inputStation As Double
 
                 Try
-                    inputStation = General.GetRawStation(StartStaEdit.Text)
+                    inputStation = valorEstacaV(StartStaEdit.Text, g_oProfile)
                 Catch ex As AutoCAD.Runtime.Exception
                     MsgBox("Please input right format for station.")
                     inputStation = g_StartStation
@@ -573,11 +573,11 @@ Public Class frmVerticalporEstaca
         StartStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationEndIndex).Text
 
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
-
         ' The LostFocus handlers check typed stations against this profile.
         g_oProfile = g_profileArr(ListView.SelectedItems(0).Index)
+
+        g_StartStation = valorEstacaV(StartStaEdit.Text, g_oProfile)
+        g_EndStation = valorEstacaV(EndStaEdit.Text, g_oProfile)
 
     End Sub
     Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
