@@ -30,7 +30,7 @@ Public Class HorizontalRangeTests
         RunCommand("HORIZONTAL", Sub(f)
                                      Dim list = Control(Of ListView)(f, "ListView")
                                      list.Items(1).Selected = True
-                                     Control(Of TextBox)(f, "StartStaEdit").Text = "70+10.000"
+                                     Control(Of TextBox)(f, "StartStaEdit").Text = "64+0.000"
                                      Handle(f, "StartStaEdit_LostFocus")
                                      startText = Control(Of TextBox)(f, "StartStaEdit").Text
                                      list.Items(0).Checked = False

@@ -186,7 +186,7 @@ Public Class frmAlinhamentoHorizontal
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AeccAlignment) As Double
         Dim roundedVal As Double
 
-        roundedVal = General.GetRawStation(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal))
+        roundedVal = Util.valorEstaca(Util.formataEstacaExibeAlinhHorizontal(oAlignment, rawVal), oAlignment)
         Return roundedVal
     End Function
 
@@ -238,7 +238,7 @@ Public Class frmAlinhamentoHorizontal
 
             Dim dTempVal As Double
             Try
-                dTempVal = General.GetRawStation(EndStaEdit.Text)
+                dTempVal = Util.valorEstaca(EndStaEdit.Text, g_oAlignment)
             Catch objUserBreak As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 ' An unreadable entry keeps the last accepted end station.
@@ -301,7 +301,7 @@ Public Class frmAlinhamentoHorizontal
 
             Dim dTempVal As Double
             Try
-                dTempVal = General.GetRawStation(StartStaEdit.Text)
+                dTempVal = Util.valorEstaca(StartStaEdit.Text, g_oAlignment)
             Catch objUserBreak As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 ' An unreadable entry keeps the last accepted start station.
@@ -432,8 +432,8 @@ Public Class frmAlinhamentoHorizontal
                         ' The range comes from the row's text, not from g_StartStation or
                         ' g_EndStation, so an edited station reaches the report only through the
                         ' TextChanged handlers writing it back into the row.
-                        dStartStation = General.GetRawStation(oListItem.SubItems(3).Text)
-                        dEndStation = General.GetRawStation(oListItem.SubItems(4).Text)
+                        dStartStation = Util.valorEstaca(oListItem.SubItems(3).Text, oAlignSta)
+                        dEndStation = Util.valorEstaca(oListItem.SubItems(4).Text, oAlignSta)
 
                         sResult = ReportWriter.AppendReportAlinhamentoHorizontal(oAlignSta, dStartStation, dEndStation, g_reportFileName, iCurRecord)
 
@@ -482,9 +482,9 @@ Public Class frmAlinhamentoHorizontal
 
         ' Reparsed from the displayed text, so the bounds hold the rounded values that the range
         ' checks compare against.
-        g_StartStation = General.GetRawStation(StartStaEdit.Text)
-        g_EndStation = General.GetRawStation(EndStaEdit.Text)
         g_oAlignment = g_alignArr(ListView.SelectedItems(0).Index)
+        g_StartStation = Util.valorEstaca(StartStaEdit.Text, g_oAlignment)
+        g_EndStation = Util.valorEstaca(EndStaEdit.Text, g_oAlignment)
 
     End Sub
 
