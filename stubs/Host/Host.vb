@@ -20,6 +20,10 @@ Module Host
         Dim intl As RegistryKey = Registry.CurrentUser.CreateSubKey("Control Panel\International")
         intl.SetValue("sDecimal", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
         intl.SetValue("sThousand", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator)
+        ' An installed AutoCAD keeps its all-users folder (the toolbox configuration is under it) here,
+        ' with a trailing separator; the host example's own folder ships beside it.
+        Registry.LocalMachine.CreateSubKey("SOFTWARE\Autodesk\AutoCAD\R17.2\ACAD-7000:409").SetValue("AllUsersRootFolder",
+            IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AllUsers") & IO.Path.DirectorySeparatorChar)
 
         Dim doc As Document = Application.DocumentManager.Open(args(0))
         Dim commands As New Dictionary(Of String, MethodInfo)(StringComparer.OrdinalIgnoreCase)
