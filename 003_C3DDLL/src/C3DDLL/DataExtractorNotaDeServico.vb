@@ -9,6 +9,7 @@ Imports Autodesk.AECC.Interop.Land
 Imports Autodesk.AECC.Interop.Roadway
 Imports System.Runtime.InteropServices
 
+Namespace C3DDLL
 Module DataExtractorNotaDeServico
     ''' <summary>
     ''' Module state shared by ExtractDataNS, which fills it, and montaLayout, which reads it.
@@ -1366,3 +1367,4 @@ Proximo:
     End Function
 #End Region
 End Module
+End Namespace

@@ -1,2 +1,0 @@
-Namespace DummyScripting
-End Namespace
