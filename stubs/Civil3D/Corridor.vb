@@ -1,11 +1,11 @@
 ' Stand-in for the CAD host (Civil 3D's COM API): corridors and sample lines. The drawing file
 ' gives a corridor's baselines (an alignment and its profile, by name) and their regions, each
-' applying one of the roadway document's assemblies. An assembly's subassemblies lay links outward
-' from the baseline point, left or right, each from the end of the one before on that side (or
-' of the subassembly before on that side), by a width and a slope (rise over run, outward). The
-' links and points at a station are computed from that definition: offset from the baseline,
-' elevation relative to the baseline's profile there. An alignment's sample line groups list their
-' sample lines.
+' applying one of the roadway document's assemblies. An assembly's subassemblies lay their links
+' outward from the baseline point on their side, each subassembly starting where the one before
+' on that side ended; a link is given by its code, width, slope (rise over run, outward) and its
+' outer point's code. The links and points at a station are computed from that definition:
+' offsets from the baseline, elevations relative to the baseline's profile there. An alignment's
+' sample line groups list their sample lines.
 Imports Autodesk.AECC.Interop.Land
 Imports Autodesk.AECC.Interop.Roadway
 Imports Autodesk.AutoCAD.DatabaseServices

@@ -323,6 +323,8 @@ Namespace C3DDLL
                 g_oAeccDoc = g_oCivilApp.ActiveDocument
                 ' Without an active document this throws and the method returns False.
                 g_oAeccDb = g_oCivilApp.ActiveDocument.Database
+                g_oCivilRoadwayApp = oApp.GetInterfaceObject(sRoadwayAppName)
+                g_oRoadwayDocument = g_oCivilRoadwayApp.ActiveDocument
 
                 Return True
             Catch ex As Exception
@@ -384,6 +386,18 @@ Namespace C3DDLL
 
             If InitCivil3D() Then
                 Dim frm As frmVerticalporEstaca = New frmVerticalporEstaca
+                Application.ShowModalDialog(frm)
+            Else
+                MsgBox("Erro ao iniciar DLL")
+            End If
+        End Sub
+
+        <Autodesk.AutoCAD.Runtime.CommandMethod("NOTADESERVICOCANAL")> _
+        Public Shared Sub executarNSCanal()
+
+            If InitCivil3D() Then
+                Dim frm As frmNotaDeServico = New frmNotaDeServico
+                frm.Tabela = True
                 Application.ShowModalDialog(frm)
             Else
                 MsgBox("Erro ao iniciar DLL")

@@ -975,7 +975,53 @@ Namespace C3DDLL
                                                        ByVal rptName As String,
                                                        ByVal sCodeName As String,
                                                        ByVal lastrow As Long) As Long
+            Dim excelApp As Microsoft.Office.Interop.Excel.Application
+            Dim excelWorkBook As Microsoft.Office.Interop.Excel.Workbook
+            Dim xlWorkSheet As Microsoft.Office.Interop.Excel.Worksheet
 
+            Try
+                'Abertura do arquivo de relatório
+                excelApp = New Microsoft.Office.Interop.Excel.Application
+                excelApp.Workbooks.Open(rptName)
+                excelWorkBook = excelApp.Workbooks(1)
+                xlWorkSheet = excelWorkBook.Worksheets(1)
+
+                PreencheEstilos()
+
+                DataExtractorNotaDeServico.ExtractDataNSCanal(oCorridor, oBaseline, oSampleLineGroup, stationStart, stationEnd, sCodeName)
+
+                ' matrizExcel rows are sheet rows. Cells left from an earlier report are cleared.
+                Array.Clear(matrizExcel, 0, matrizExcel.Length)
+                g_tlbHeadArr = {"Código", "Afastamento", "Cota", "Inclinação"}
+                minhaLinha = lastrow
+                matrizExcelLastCol1 = 0
+                matrizExcelLastCol2 = 0
+                For Each dStation As Double In DataExtractorNotaDeServico.g_oSlopeStakeData.Keys
+                    AppendSingleTable(oCorridor, dStation, xlWorkSheet)
+                Next
+                matrizExcelLastLin = minhaLinha - 1
+                ' AppendSingleTable leaves in matrizExcelLastCol2 the widest right side, counted
+                ' from the EIXO column, which preencheExcel puts at matrizExcelLastCol1 + 1.
+                matrizExcelLastCol2 = matrizExcelLastCol1 + 1 + matrizExcelLastCol2
+
+                preencheExcel(xlWorkSheet)
+
+                excelApp.ActiveWindow.DisplayGridlines = False
+
+                Return minhaLinha + 3
+            Catch ex As System.Exception
+                MsgBox(ex.Message)
+                Return lastrow
+            Finally
+                excelApp.DisplayAlerts = False
+                excelWorkBook.Save()
+                excelWorkBook.Close()
+                excelApp.Quit()
+
+                releaseObject(excelApp)
+                releaseObject(excelWorkBook)
+                releaseObject(xlWorkSheet)
+            End Try
         End Function
 
 
@@ -989,17 +1035,62 @@ Namespace C3DDLL
         Private Sub AppendSingleTable(ByVal oCorridor As AeccCorridor,
                                       ByVal dStation As Double,
                                       ByRef xlWorkSheet As Microsoft.Office.Interop.Excel.Worksheet)
+            Dim ponto As Object = DataExtractorNotaDeServico.g_oSlopeStakeData.Item(dStation)
+            Dim oLeft As Object = ponto(DataExtractorNotaDeServico.nLeftIndex)
+            Dim oRight As Object = ponto(DataExtractorNotaDeServico.nRightIndex)
+            Dim keys As Object = oLeft.Keys
+            Dim i As Integer
+            Dim col As Integer = 2
+            Dim eixo As Integer
 
+            ' Column 1 holds the captions and column 2 the left end; the left points follow from
+            ' the farthest in, then EIXO, the right points from the nearest out and the right end.
+            WriteOneTableRow2(g_tlbHeadArr, 1, oCorridor.Baselines.Item(0).Alignment.GetStationStringWithEquations(dStation))
+            WriteOneTableRow(ponto(DataExtractorNotaDeServico.nLeftEndIndex), col)
+            For i = UBound(keys) To 0 Step -1
+                col = col + 1
+                WriteOneTableRow(oLeft.Item(keys(i)), col)
+            Next
+            col = col + 1
+            eixo = col
+            matrizExcel(minhaLinha, eixo, 0) = "EIXO"
+            For Each key As Object In oRight.Keys
+                col = col + 1
+                WriteOneTableRow(oRight.Item(key), col)
+            Next
+            col = col + 1
+            WriteOneTableRow(ponto(DataExtractorNotaDeServico.nRightEndIndex), col)
+
+            matrizExcelLastCol1 = Math.Max(matrizExcelLastCol1, eixo - 1)
+            matrizExcelLastCol2 = Math.Max(matrizExcelLastCol2, col - eixo)
+            minhaLinha = minhaLinha + 4
         End Sub
 
 
+        ''' <summary>
+        ''' Writes one point's entries (code, offset, elevation, slope), or an end's (cut or fill,
+        ''' distance, slope), down column controle2 of the block starting at minhaLinha.
+        ''' </summary>
         Private Sub WriteOneTableRow(ByVal arrData As Object, ByVal controle2 As Integer)
-
+            Dim i As Integer
+            For i = 0 To UBound(arrData)
+                matrizExcel(minhaLinha + i, controle2, 0) = arrData(i)
+            Next
         End Sub
 
 
+        ''' <summary>
+        ''' Writes the station row at minhaLinha, tagged "C" (the "Estaca:" label) and "D" (estaca
+        ''' in column 2), then starts the block on the next row, tagged "B", with arrData's
+        ''' captions down column controle2.
+        ''' </summary>
         Private Sub WriteOneTableRow2(ByVal arrData As Object, ByVal controle2 As Integer, ByVal estaca As String)
-
+            matrizExcel(minhaLinha, 1, 1) = "C"
+            matrizExcel(minhaLinha, 2, 0) = estaca
+            matrizExcel(minhaLinha, 2, 1) = "D"
+            minhaLinha = minhaLinha + 1
+            matrizExcel(minhaLinha, 0, 1) = "B"
+            WriteOneTableRow(arrData, controle2)
         End Sub
 
         Private Sub preencheCells(ByRef xlWorkSheet As Microsoft.Office.Interop.Excel.Worksheet, ByRef lin As Long, ByRef col As Integer, ByVal desloc As Integer)
