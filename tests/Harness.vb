@@ -1,6 +1,9 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 
+' The harness runs one form at a time, so test classes must not run in parallel.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 
 ''' <summary>
 ''' Runs a command's form as the host example does: opens a test drawing, shows the form, presses
@@ -64,6 +67,11 @@ Public Module Harness
 
     Public Sub Click(ByVal f As Form, ByVal name As String)
         Control(Of Button)(f, name).PerformClick()
+    End Sub
+
+    ''' <summary>Raises a control's LostFocus, as moving the focus away from it does.</summary>
+    Public Sub Leave(ByVal c As Control)
+        GetType(Control).GetMethod("OnLostFocus", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
 
     ''' <summary>The report as the Excel stand-in saved it: rows of tab-separated cells.</summary>
