@@ -500,9 +500,11 @@ Friend Class NSTabela_ExtractData
                     estacaDados.estacaS = oStation
                     estacaDados.norteS = FormatCoordSettings(northingLocated)
                     estacaDados.esteS = FormatCoordSettings(eastingLocated)
-                    ' The host gives the direction as an azimuth, clockwise from north.
-                    estacaDados.azimuteS = FormatDirSettings(locatedDirAngle)
-                    estacaDados.azimute = locatedDirAngle
+                    ' π/2 − angle converts an angle counterclockwise from east into an azimuth
+                    ' clockwise from north, so 30° becomes 60°. The result is not wrapped here,
+                    ' and an input above π/2 gives a negative value.
+                    estacaDados.azimuteS = FormatDirSettings(Math.PI / 2 - locatedDirAngle)
+                    estacaDados.azimute = Math.PI / 2 - locatedDirAngle
                     estacaDados.norte = northingLocated
                     estacaDados.este = eastingLocated
 
@@ -864,7 +866,7 @@ Friend Class NSTabela_ExtractData
         Dim sAngle As String
         If eAngleType = StakeAngleType.DIRECTION Then
             Dim dDirection As Double = ReportUtilities.CalcDirRad(OccupiedPt.Northing, OccupiedPt.Easting, dPtNorthing, dPtEasting)
-            ' 2 * Atan(1) is π/2: the azimuth of a direction counterclockwise from east.
+            ' 2 * Atan(1) is π/2, the same azimuth conversion as in ExtractAzimutes.
             sAngle = FormatDirSettings(2 * Math.Atan(1) - dDirection)
         Else
             Dim dAngle As Double = Calc3PointAngle(OccupiedPt.Northing, OccupiedPt.Easting, _

@@ -2,7 +2,8 @@
 ' profiles. The drawing file gives an alignment's PIs (with each curve's radius and spiral
 ' length) and a profile's PVIs (with each vertical curve's length); tangents, arcs, spirals,
 ' geometry points, coordinates at a station and offset, station strings and elevations are
-' computed from them as Civil 3D would. Directions are azimuths in radians, clockwise from north.
+' computed from them as Civil 3D would. Entity directions are azimuths in radians, clockwise
+' from north; PointLocationEx gives its direction counterclockwise from east.
 Imports System.Math
 Imports Autodesk.AutoCAD.DatabaseServices
 
@@ -146,7 +147,10 @@ Namespace Autodesk.AECC.Interop.Land
             Return New AeccAlignmentStations(_points)
         End Function
 
-        ''' <summary>The point at a station and offset (positive to the right) and the direction there.</summary>
+        ''' <summary>
+        ''' The point at a station and offset (positive to the right), and the direction there as an
+        ''' angle counterclockwise from east, which is how the plug-ins read it.
+        ''' </summary>
         Public Function PointLocationEx(ByVal station As Double, ByVal offset As Double, ByVal tolerance As Double,
                                         ByRef easting As Double, ByRef northing As Double, ByRef bearing As Double) As AeccAlignmentReturnValue
             If station < StartingStation - 0.000001 OrElse station > EndingStation + 0.000001 Then Return AeccAlignmentReturnValue.aeccStationOutOfRange
@@ -158,6 +162,8 @@ Namespace Autodesk.AECC.Interop.Land
             Next
             easting += offset * Cos(bearing)
             northing -= offset * Sin(bearing)
+            bearing = PI / 2 - bearing
+            If bearing < 0 Then bearing += 2 * PI
             Return AeccAlignmentReturnValue.aeccOK
         End Function
 
