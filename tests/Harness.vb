@@ -1,6 +1,9 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 
+' One pending form, one message list and WinForms' single UI thread: tests run one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 
 ''' <summary>
 ''' Runs a command's form as the host example does: opens a test drawing, shows the form, presses

@@ -219,7 +219,7 @@ Public Class frmHorizontalporEstaca
     ''' precision shown to the user.
     ''' </summary>
     Private Function GetRoundedStationVal(ByVal rawVal As Double, ByVal oAlignment As AeccAlignment) As Double
-        GetRoundedStationVal = GetRawStation(formataEstacaExibeHorizontalPorEstaca(oAlignment, rawVal))
+        GetRoundedStationVal = valorEstaca(formataEstacaExibeHorizontalPorEstaca(oAlignment, rawVal), oAlignment)
     End Function
 
     Private Sub HelpButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles HelpButton.Click
@@ -266,7 +266,7 @@ Public Class frmHorizontalporEstaca
             Try
                 ' Only an AutoCAD runtime exception from parsing is caught here. In that case the
                 ' last accepted end station is kept.
-                EndStation = GetRawStation(EndStaEdit.Text)
+                EndStation = valorEstaca(EndStaEdit.Text, g_oAlignment)
             Catch ExceptionErr As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 EndStation = g_EndStation
@@ -328,7 +328,7 @@ Public Class frmHorizontalporEstaca
             Try
                 ' Only an AutoCAD runtime exception from parsing is caught here. In that case the
                 ' last accepted start station is kept.
-                StartStation = GetRawStation(StartStaEdit.Text)
+                StartStation = valorEstaca(StartStaEdit.Text, g_oAlignment)
             Catch ExceptionErr As Autodesk.AutoCAD.Runtime.Exception
                 MsgBox("Please input right format for station.")
                 StartStation = g_StartStation
@@ -504,8 +504,8 @@ Public Class frmHorizontalporEstaca
         StartStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationStartIndex).Text
         EndStaEdit.Text = ListView.SelectedItems(0).SubItems(nStationEndIndex).Text
 
-        g_StartStation = GetRawStation(StartStaEdit.Text)
-        g_EndStation = GetRawStation(EndStaEdit.Text)
+        g_StartStation = valorEstaca(StartStaEdit.Text, g_alignArr(ListView.SelectedItems(0).Index))
+        g_EndStation = valorEstaca(EndStaEdit.Text, g_alignArr(ListView.SelectedItems(0).Index))
 
         g_oAlignment = g_alignArr(ListView.SelectedItems(0).Index)
     End Sub

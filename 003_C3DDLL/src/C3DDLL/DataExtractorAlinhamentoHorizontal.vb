@@ -1385,7 +1385,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         ' Rows without both arc directions are skipped, so a spiral with no arc produces no
         ' output.
         For i = 0 To linhaPontosExtras - 1
-            If matrizPontosExtras(i, 0) <> Nothing And matrizPontosExtras(i, 1) <> Nothing Then
+            If matrizPontosExtras(i, 0) IsNot Nothing And matrizPontosExtras(i, 1) IsNot Nothing Then
                 matrizFinalPE(linhaFinalPE, 0) = indNome
                 matrizFinalPE(linhaFinalPE, 1) = matrizPontosExtras(i, 23).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
                 matrizFinalPERowSpan(linhaFinalPE, 0) = 2
