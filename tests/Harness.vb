@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 
-' The harness runs one form at a time, so test classes must not run in parallel.
+' One pending form, one message list and WinForms' single UI thread: tests run one at a time.
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
 
