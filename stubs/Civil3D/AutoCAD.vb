@@ -117,11 +117,11 @@ Namespace Autodesk.AutoCAD.Interop
             End Get
         End Property
 
-        ''' <summary>Answers the Civil applications' ProgIDs of this version, as a registered install would.</summary>
+        ''' <summary>Answers the Civil applications' ProgIDs the plug-ins name, as a registered install would.</summary>
         Public Function GetInterfaceObject(ByVal progId As String) As Object Implements IAcadApplication.GetInterfaceObject
             Dim app As Object
             Select Case progId
-                Case "AeccXUiLand.AeccApplication.10.4" : app = New Autodesk.AECC.Interop.UiLand.AeccApplication()
+                Case "AeccXUiLand.AeccApplication.10.4", "AeccXUiLand.AeccApplication.6.0" : app = New Autodesk.AECC.Interop.UiLand.AeccApplication()
                 Case "AeccXUiRoadway.AeccRoadwayApplication.10.4" : app = New Autodesk.AECC.Interop.UiRoadway.AeccRoadwayApplication()
                 Case Else : Throw New System.Runtime.InteropServices.COMException("Problem in loading application " & progId)
             End Select

@@ -1,7 +1,8 @@
 ' Stand-in for the CAD host (AutoCAD Civil 3D): reads a drawing file into the stand-in's objects.
 ' A drawing file is plain XML. Each element names a class of this assembly and each attribute one
 ' of its properties; an element named after a property of its parent holds that property's value
-' (its children, for a collection) or, with attributes only, its settings.
+' (its children, for a collection; itself, for a property of type XElement) or, with attributes
+' only, its settings.
 Imports System.Reflection
 Imports System.Xml.Linq
 
@@ -43,6 +44,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                         CType(current, System.Collections.IList).Add(v)
                         Done(v, o)
                     Next
+                ElseIf p.PropertyType Is GetType(XElement) Then
+                    p.SetValue(o, child, Nothing)
                 ElseIf current Is Nothing AndAlso child.HasElements AndAlso FindType(child.Elements().First().Name.LocalName) IsNot Nothing Then
                     ' A property element holding one object element.
                     current = Read(child.Elements().First())
