@@ -40,6 +40,15 @@ Partial Class frmNotaDeServico
         Me.Label7 = New System.Windows.Forms.Label()
         Me.ReportFileNameEdit = New System.Windows.Forms.TextBox()
         Me.FileSelectionButton = New System.Windows.Forms.Button()
+        Me.LayoutFrame = New System.Windows.Forms.GroupBox()
+        Me.Label5 = New System.Windows.Forms.Label()
+        Me.TituloProjetoEdit = New System.Windows.Forms.TextBox()
+        Me.Label6 = New System.Windows.Forms.Label()
+        Me.TrechoEdit = New System.Windows.Forms.TextBox()
+        Me.Label8 = New System.Windows.Forms.Label()
+        Me.TemplateEdit = New System.Windows.Forms.TextBox()
+        Me.Label9 = New System.Windows.Forms.Label()
+        Me.PrefixoEdit = New System.Windows.Forms.TextBox()
         Me.progressBarLabel = New System.Windows.Forms.GroupBox()
         Me.ProgressBar = New System.Windows.Forms.ProgressBar()
         Me.ExecuteButton = New System.Windows.Forms.Button()
@@ -47,6 +56,7 @@ Partial Class frmNotaDeServico
         Me.HelpButton = New System.Windows.Forms.Button()
         Me.GroupBox1.SuspendLayout()
         Me.Frame3.SuspendLayout()
+        Me.LayoutFrame.SuspendLayout()
         Me.progressBarLabel.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -240,13 +250,104 @@ Partial Class frmNotaDeServico
         Me.FileSelectionButton.Text = "..."
         Me.FileSelectionButton.UseVisualStyleBackColor = False
         '
+        'LayoutFrame
+        '
+        Me.LayoutFrame.Controls.Add(Me.Label5)
+        Me.LayoutFrame.Controls.Add(Me.TituloProjetoEdit)
+        Me.LayoutFrame.Controls.Add(Me.Label6)
+        Me.LayoutFrame.Controls.Add(Me.TrechoEdit)
+        Me.LayoutFrame.Controls.Add(Me.Label8)
+        Me.LayoutFrame.Controls.Add(Me.TemplateEdit)
+        Me.LayoutFrame.Controls.Add(Me.Label9)
+        Me.LayoutFrame.Controls.Add(Me.PrefixoEdit)
+        Me.LayoutFrame.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.LayoutFrame.ForeColor = System.Drawing.Color.Navy
+        Me.LayoutFrame.Location = New System.Drawing.Point(13, 252)
+        Me.LayoutFrame.Name = "LayoutFrame"
+        Me.LayoutFrame.Size = New System.Drawing.Size(528, 95)
+        Me.LayoutFrame.TabIndex = 3
+        Me.LayoutFrame.TabStop = False
+        Me.LayoutFrame.Text = "Layouts"
+        '
+        'Label5
+        '
+        Me.Label5.AutoSize = True
+        Me.Label5.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label5.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label5.Location = New System.Drawing.Point(11, 28)
+        Me.Label5.Name = "Label5"
+        Me.Label5.Size = New System.Drawing.Size(103, 15)
+        Me.Label5.TabIndex = 0
+        Me.Label5.Text = "Título do Projeto:"
+        '
+        'TituloProjetoEdit
+        '
+        Me.TituloProjetoEdit.Location = New System.Drawing.Point(120, 25)
+        Me.TituloProjetoEdit.Name = "TituloProjetoEdit"
+        Me.TituloProjetoEdit.Size = New System.Drawing.Size(138, 21)
+        Me.TituloProjetoEdit.TabIndex = 1
+        '
+        'Label6
+        '
+        Me.Label6.AutoSize = True
+        Me.Label6.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label6.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label6.Location = New System.Drawing.Point(275, 28)
+        Me.Label6.Name = "Label6"
+        Me.Label6.Size = New System.Drawing.Size(50, 15)
+        Me.Label6.TabIndex = 2
+        Me.Label6.Text = "Trecho:"
+        '
+        'TrechoEdit
+        '
+        Me.TrechoEdit.Location = New System.Drawing.Point(381, 25)
+        Me.TrechoEdit.Name = "TrechoEdit"
+        Me.TrechoEdit.Size = New System.Drawing.Size(138, 21)
+        Me.TrechoEdit.TabIndex = 3
+        '
+        'Label8
+        '
+        Me.Label8.AutoSize = True
+        Me.Label8.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label8.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label8.Location = New System.Drawing.Point(11, 62)
+        Me.Label8.Name = "Label8"
+        Me.Label8.Size = New System.Drawing.Size(90, 15)
+        Me.Label8.TabIndex = 4
+        Me.Label8.Text = "Bloco Modelo:"
+        '
+        'TemplateEdit
+        '
+        Me.TemplateEdit.Location = New System.Drawing.Point(120, 59)
+        Me.TemplateEdit.Name = "TemplateEdit"
+        Me.TemplateEdit.Size = New System.Drawing.Size(138, 21)
+        Me.TemplateEdit.TabIndex = 5
+        '
+        'Label9
+        '
+        Me.Label9.AutoSize = True
+        Me.Label9.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label9.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.Label9.Location = New System.Drawing.Point(275, 62)
+        Me.Label9.Name = "Label9"
+        Me.Label9.Size = New System.Drawing.Size(100, 15)
+        Me.Label9.TabIndex = 6
+        Me.Label9.Text = "Prefixo do Layout:"
+        '
+        'PrefixoEdit
+        '
+        Me.PrefixoEdit.Location = New System.Drawing.Point(381, 59)
+        Me.PrefixoEdit.Name = "PrefixoEdit"
+        Me.PrefixoEdit.Size = New System.Drawing.Size(138, 21)
+        Me.PrefixoEdit.TabIndex = 7
+        '
         'progressBarLabel
         '
         Me.progressBarLabel.Controls.Add(Me.ProgressBar)
-        Me.progressBarLabel.Location = New System.Drawing.Point(13, 252)
+        Me.progressBarLabel.Location = New System.Drawing.Point(13, 353)
         Me.progressBarLabel.Name = "progressBarLabel"
         Me.progressBarLabel.Size = New System.Drawing.Size(227, 46)
-        Me.progressBarLabel.TabIndex = 3
+        Me.progressBarLabel.TabIndex = 4
         Me.progressBarLabel.TabStop = False
         Me.progressBarLabel.Text = "Criando Relatório..."
         '
@@ -261,10 +362,10 @@ Partial Class frmNotaDeServico
         '
         Me.ExecuteButton.BackColor = System.Drawing.SystemColors.ActiveBorder
         Me.ExecuteButton.Font = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.ExecuteButton.Location = New System.Drawing.Point(256, 264)
+        Me.ExecuteButton.Location = New System.Drawing.Point(256, 365)
         Me.ExecuteButton.Name = "ExecuteButton"
         Me.ExecuteButton.Size = New System.Drawing.Size(85, 34)
-        Me.ExecuteButton.TabIndex = 4
+        Me.ExecuteButton.TabIndex = 5
         Me.ExecuteButton.Text = "Criar Relatório"
         Me.ExecuteButton.UseVisualStyleBackColor = False
         '
@@ -272,10 +373,10 @@ Partial Class frmNotaDeServico
         '
         Me.CancelButton.BackColor = System.Drawing.SystemColors.ActiveBorder
         Me.CancelButton.Font = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CancelButton.Location = New System.Drawing.Point(358, 264)
+        Me.CancelButton.Location = New System.Drawing.Point(358, 365)
         Me.CancelButton.Name = "CancelButton"
         Me.CancelButton.Size = New System.Drawing.Size(83, 34)
-        Me.CancelButton.TabIndex = 5
+        Me.CancelButton.TabIndex = 6
         Me.CancelButton.Text = "Cancelar"
         Me.CancelButton.UseVisualStyleBackColor = False
         '
@@ -283,10 +384,10 @@ Partial Class frmNotaDeServico
         '
         Me.HelpButton.BackColor = System.Drawing.SystemColors.ActiveBorder
         Me.HelpButton.Font = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.HelpButton.Location = New System.Drawing.Point(458, 264)
+        Me.HelpButton.Location = New System.Drawing.Point(458, 365)
         Me.HelpButton.Name = "HelpButton"
         Me.HelpButton.Size = New System.Drawing.Size(83, 34)
-        Me.HelpButton.TabIndex = 6
+        Me.HelpButton.TabIndex = 7
         Me.HelpButton.Text = "Ajuda"
         Me.HelpButton.UseVisualStyleBackColor = False
         '
@@ -295,11 +396,12 @@ Partial Class frmNotaDeServico
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.SystemColors.Window
-        Me.ClientSize = New System.Drawing.Size(561, 315)
+        Me.ClientSize = New System.Drawing.Size(561, 416)
         Me.Controls.Add(Me.HelpButton)
         Me.Controls.Add(Me.CancelButton)
         Me.Controls.Add(Me.ExecuteButton)
         Me.Controls.Add(Me.progressBarLabel)
+        Me.Controls.Add(Me.LayoutFrame)
         Me.Controls.Add(Me.Frame3)
         Me.Controls.Add(Me.GroupBox1)
         Me.Controls.Add(Me.Label15)
@@ -312,6 +414,8 @@ Partial Class frmNotaDeServico
         Me.GroupBox1.PerformLayout()
         Me.Frame3.ResumeLayout(False)
         Me.Frame3.PerformLayout()
+        Me.LayoutFrame.ResumeLayout(False)
+        Me.LayoutFrame.PerformLayout()
         Me.progressBarLabel.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()
@@ -335,6 +439,15 @@ Partial Class frmNotaDeServico
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents ReportFileNameEdit As System.Windows.Forms.TextBox
     Friend WithEvents FileSelectionButton As System.Windows.Forms.Button
+    Friend WithEvents LayoutFrame As System.Windows.Forms.GroupBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents TituloProjetoEdit As System.Windows.Forms.TextBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents TrechoEdit As System.Windows.Forms.TextBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents TemplateEdit As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents PrefixoEdit As System.Windows.Forms.TextBox
     Friend WithEvents progressBarLabel As System.Windows.Forms.GroupBox
     Friend WithEvents ProgressBar As System.Windows.Forms.ProgressBar
     Friend WithEvents ExecuteButton As System.Windows.Forms.Button

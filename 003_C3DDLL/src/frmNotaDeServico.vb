@@ -5,7 +5,8 @@ Imports Autodesk.AECC.Interop.Roadway
 ''' <summary>
 ''' Lets the user choose a corridor, its baseline, a sample line group of the baseline's alignment,
 ''' a link code and a station range. Tabela is set for Nota de Serviço-Tabela, which writes the
-''' table report.
+''' table report; without it, Nota de Serviço draws layouts with the project title, trecho, template
+''' block and layout prefix given.
 ''' </summary>
 Public Class frmNotaDeServico
 
@@ -42,6 +43,7 @@ Public Class frmNotaDeServico
             If Tabela Then
                 Text = "Nota de Serviço-Tabela"
                 Label15.Text = Text
+                LayoutFrame.Visible = False
             End If
 
             ' The default report goes in the drawing's directory under a fixed file name.
@@ -155,6 +157,14 @@ Public Class frmNotaDeServico
             End If
 
             If SampleLineGroupCombo.SelectedIndex < 0 Then Exit Sub
+
+            ' Nota de Serviço draws a layout per sample line in range instead of the table report.
+            If Not Tabela Then
+                ExtractDataNS(g_oCorridor, g_oBaseline, g_oBaseline.Alignment.SampleLineGroups.Item(SampleLineGroupCombo.SelectedIndex),
+                              valorEstaca(StartStaEdit.Text, g_oBaseline.Alignment), valorEstaca(EndStaEdit.Text, g_oBaseline.Alignment),
+                              CodeCombo.Text, TituloProjetoEdit.Text, TrechoEdit.Text, TemplateEdit.Text, PrefixoEdit.Text)
+                Exit Sub
+            End If
 
             progressBarLabel.Visible = True
             ProgressBar.Visible = True

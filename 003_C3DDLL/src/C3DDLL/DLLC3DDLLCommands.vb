@@ -392,6 +392,17 @@ Namespace C3DDLL
             End If
         End Sub
 
+        <Autodesk.AutoCAD.Runtime.CommandMethod("NOTADESERVICO")> _
+        Public Shared Sub executarNS()
+
+            If InitCivil3D() Then
+                Dim frm As frmNotaDeServico = New frmNotaDeServico
+                Application.ShowModalDialog(frm)
+            Else
+                MsgBox("Erro ao iniciar DLL")
+            End If
+        End Sub
+
         <Autodesk.AutoCAD.Runtime.CommandMethod("NOTADESERVICOCANAL")> _
         Public Shared Sub executarNSCanal()
 

@@ -440,7 +440,7 @@ Module DataExtractorNotaDeServico
                 ' bottom is raised by (section min - view min) and the top lowered by (view max -
                 ' section max). Example: view 100-120 and section 104-115 give bottom +4 and top
                 ' -5.
-                pontoInicialZoom(0) = matrizPontoCota(i, 190) + matrizPontoCota(i, 203) + matrizPontoCota(i, 195)
+                pontoInicialZoom(0) = matrizPontoCota(i, 190) - matrizPontoCota(i, 204) + matrizPontoCota(i, 195)
                 pontoInicialZoom(1) = matrizPontoCota(i, 191) + (matrizPontoCota(i, 196) - matrizPontoCota(i, 202))
 
                 pontoFinalZoom(0) = matrizPontoCota(i, 192) - matrizPontoCota(i, 203) + matrizPontoCota(i, 194)
@@ -757,7 +757,7 @@ Module DataExtractorNotaDeServico
                     cadText.StyleName = "ARIAL"
                     cadText.AttachmentPoint = AcAttachmentPoint.acAttachmentPointMiddleCenter
                 Next
-                primeiraColunaOffsets = matrizPontoCota(i, 199) * 2 + 2 + matrizPontoCota(i, 199) * 2
+                primeiraColunaOffsets = matrizPontoCota(i, 198) * 2 + 2 + matrizPontoCota(i, 199) * 2
                 numeroPonto = 1
 
                 'LINHAS PARA CALCULAR INICIO
