@@ -1,0 +1,42 @@
+Imports System.Windows.Forms
+Imports System.Xml.Linq
+Imports Xunit
+
+Public Class NotaDeServicoTests
+
+    <Fact>
+    Public Sub CriarRelatorioDrawsALayoutPerSampleLineInRange()
+        Dim folder As String = OpenDrawing("corridor.xml")
+        RunCommand("NOTADESERVICO", Sub(f)
+                                        Control(Of TextBox)(f, "EndStaEdit").Text = "1+00.000"
+                                        Control(Of TextBox)(f, "TituloProjetoEdit").Text = "Canal"
+                                        Control(Of TextBox)(f, "TrechoEdit").Text = "Trecho 1"
+                                        Control(Of TextBox)(f, "TemplateEdit").Text = "NS-A4"
+                                        Control(Of TextBox)(f, "PrefixoEdit").Text = "NS"
+                                        Click(f, "ExecuteButton")
+                                    End Sub)
+        Dim saved As String = IO.Path.Combine(folder, "saved.xml")
+        Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.SaveAs(saved)
+        Dim layouts = XDocument.Load(saved).Root.Element("Layouts").Elements().ToList()
+        Assert.Equal({"Model", "NS_E0", "NS_E1"}, layouts.Select(Function(l) l.@Name))
+
+        ' E1, station 20 (assembly A), profile at 100.4. Its section runs from -4 (101.4) to 9, up to
+        ' 101.9, so its view (at 100,10) spans 100 to 113 and elevations 100 to 102, with the axis
+        ' at x 104. Datum points: left -2 (100.4) and -4 (101.4); right 0, 2 (100.4), 5 (101.9).
+        Dim e1 = layouts(2).Elements().ToList()
+        Assert.Equal({"NS-A4", "8.5,4.5,0"}, {e1(0).@Name, e1(0).@InsertionPoint})
+        Assert.Equal({"106.5,11.15,0", "5", "true"}, {e1(1).@ViewCenter, e1(1).@CustomScale, e1(1).@DisplayLocked})
+        Dim cells = Function(t As XElement) t.Elements("Cell").Select(Function(c) c.@Row & "," & c.@Column & ":" & c.@Value)
+        Assert.Equal({"0,0:1", "1,0:2.000", "2,0:100.400", "0,1:33", "1,1:4.000", "2,1:101.400"}, cells(e1(2)))
+        Assert.Equal({"0,0:1", "1,0:2.000", "2,0:100.400", "0,1:33", "1,1:5.000", "2,1:101.900"}, cells(e1(9)))
+        Assert.Equal({"1+00.000", "100.400", "100.400", "Canal", "Trecho 1", "1:200"}, e1.Skip(3).Take(6).Select(Function(t) t.@TextString))
+
+        ' Its markers, last in model space: a leader up or down from each point, a circle, a number.
+        Dim markers = layouts(0).Elements().Skip(12).ToList()
+        Assert.Equal({"102,10.4,0>102,12.4,0", "100,11.4,0>100,6.4,0", "106,10.4,0>106,15.4,0", "109,11.9,0>109,9.9,0"},
+                     markers.Where(Function(m) m.Name = "AcadLine").Select(Function(m) m.@StartPoint & ">" & m.@EndPoint))
+        Assert.Equal({"1", "33", "1", "33"}, markers.Where(Function(m) m.Name = "AcadMText").Select(Function(m) m.@TextString))
+        Assert.Equal(24, layouts(0).Elements().Count())
+    End Sub
+
+End Class
