@@ -279,9 +279,9 @@ Namespace Autodesk.AECC.Interop.Land
     Partial Public Class AeccSampleLine
         Implements IAeccSampleLine, IDrawingObject
 
-        ''' <summary>A sample line's one section is the ground of its group's alignment.</summary>
+        ''' <summary>A sample line's first section is the ground of its group's alignment.</summary>
         Public Sub Loaded(ByVal parent As Object) Implements IDrawingObject.Loaded
-            Sections.Add(New AeccGroundSection(Me, parent))
+            Sections.Insert(0, New AeccGroundSection(Me, parent))
         End Sub
 
         Private Function IAeccSampleLine_Station() As Double Implements IAeccSampleLine.Station
@@ -330,7 +330,7 @@ Namespace Autodesk.AECC.Interop.Land
 
         Public ReadOnly Property LengthLeft As Double Implements AeccSection.LengthLeft
             Get
-                Return _group.LeftSwathWidth
+                Return -_group.LeftSwathWidth
             End Get
         End Property
 
@@ -342,7 +342,7 @@ Namespace Autodesk.AECC.Interop.Land
 
         Public ReadOnly Property Links As AeccSectionLinks Implements AeccSection.Links
             Get
-                Return New AeccSectionLinks From {New AeccSectionLink With {.StartPointX = -LengthLeft, .StartPointY = ElevationMin, .EndPointX = LengthRight, .EndPointY = ElevationMin}}
+                Return New AeccSectionLinks From {New AeccSectionLink With {.StartPointX = LengthLeft, .StartPointY = ElevationMin, .EndPointX = LengthRight, .EndPointY = ElevationMin}}
             End Get
         End Property
     End Class
