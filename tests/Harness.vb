@@ -66,11 +66,6 @@ Public Module Harness
         Return f.Controls.Find(name, True).Cast(Of T)().First()
     End Function
 
-    ''' <summary>Runs one of the form's own event handlers, as the event would.</summary>
-    Public Sub Handle(ByVal f As Form, ByVal handler As String)
-        f.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
-    End Sub
-
     Public Sub Click(ByVal f As Form, ByVal name As String)
         Control(Of Button)(f, name).PerformClick()
     End Sub

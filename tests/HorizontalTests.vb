@@ -31,7 +31,7 @@ Public Class HorizontalRangeTests
                                      Dim list = Control(Of ListView)(f, "ListView")
                                      list.Items(1).Selected = True
                                      Control(Of TextBox)(f, "StartStaEdit").Text = "64+0.000"
-                                     Handle(f, "StartStaEdit_LostFocus")
+                                     Leave(Control(Of TextBox)(f, "StartStaEdit"))
                                      startText = Control(Of TextBox)(f, "StartStaEdit").Text
                                      list.Items(0).Checked = False
                                      Click(f, "ExecuteButton")

@@ -143,7 +143,7 @@ Namespace Autodesk.AECC.Interop.Land
         End Function
 
         ''' <summary>The alignment's geometry points, in station order.</summary>
-        Public Function GetStations(ByVal type As AeccStationType, ByVal majorInterval As Double, ByVal minorInterval As Double) As AeccAlignmentStations
+        Public Function GetStations(ByVal type As AeccStationType, Optional ByVal majorInterval As Double = 0, Optional ByVal minorInterval As Double = 0) As AeccAlignmentStations
             Return New AeccAlignmentStations(_points)
         End Function
 

@@ -246,10 +246,6 @@ Namespace Autodesk.AECC.Interop.Land
 
     Partial Public Class AeccAlignment
         Implements IAeccAlignment
-
-        Public Function GetStations(ByVal type As AeccStationType) As AeccAlignmentStations
-            Return GetStations(type, 0, 0)
-        End Function
     End Class
 
     Public Interface IAeccSampleLineGroup
