@@ -17,6 +17,13 @@ Public Class HorizontalTests
         Assert.Equal("1250", pi1(4))
         Assert.Equal("12+10.000", pi1(9))
         Assert.Equal("FIM", rows(eixo + 10)(0))
+        ' Acesso's first tangent runs due east: INÍCIO is its begin point (2000, 1000) heading 90°,
+        ' PI 1 (2200, 1000) turns onto 26°33'54.18" with its curve, centred at N 1100.
+        Dim acesso As Integer = Array.FindIndex(rows, Function(r) r(0) = "Alinhamento: Acesso")
+        Assert.Equal({"INÍCIO", "Y", "1000"}, rows(acesso + 4).Take(3))
+        Assert.Equal({"X", "2000", "90°00'00.00"""}, rows(acesso + 5).Skip(1).Take(3))
+        Assert.Equal({"1", "Y", "1000", "", "1100"}, rows(acesso + 6).Take(5))
+        Assert.Equal({"2200", "26°33'54.18"""}, rows(acesso + 7).Skip(2).Take(2))
     End Sub
 
 End Class

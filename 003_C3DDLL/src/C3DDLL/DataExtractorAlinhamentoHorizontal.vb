@@ -847,10 +847,10 @@ Public Module DataExtractorAlinhamentoHorizontal
         dadosfinais(linha, 1) = "Y" 'Eixo horizontal
         dadosfinais(linha + 1, 1) = "X" 'Eixo horizontal
 
-        ' When the begin point's northing differs from the first merged row's PI northing, INÍCIO
+        ' When the begin point differs from the first merged row's PI (northing or easting), INÍCIO
         ' shows the begin point alone plus the first row's direction. Otherwise INÍCIO shows the
         ' whole first merged row.
-        If val(pointData(0, 1)) <> val(matrizTodasEstruturas(0, 15)) Then
+        If val(pointData(0, 1)) <> val(matrizTodasEstruturas(0, 15)) Or val(pointData(0, 2)) <> val(matrizTodasEstruturas(0, 16)) Then
 
             dadosfinais(linha, 2) = CDbl(pointData(0, 1))
             dadosfinais(linha + 1, 2) = CDbl(pointData(0, 2))
