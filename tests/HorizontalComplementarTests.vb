@@ -17,13 +17,14 @@ Public Class HorizontalComplementarTests
         Assert.Equal(278.189, CDbl(c1(12)), 3)
         ' Curve 2 at PI (1400, 1700): az 53.130° onto 104.036°, R 250, Ls 60 each side.
         ' θs = 60/500 = 0.12 rad; Xc = Ls(1 - θ²/10 + θ⁴/216) = 59.914, Yc = Ls(θ/3 - θ³/42) = 2.398,
-        ' TL = Xc - Yc/tan θ = 40.030, TC = Yc/sin θ = 20.027; arc 50°54'22" - 2θs = 37°09'18.55",
-        ' T = 250 tan(Ac/2) = 84.025, D = 250 Ac = 162.120.
+        ' TL = Xc - Yc/tan θ = 40.030, TC = Yc/sin θ = 20.027; Deflexão is the PI's turn 50°54'22.11",
+        ' Ac the arc's 50°54'22" - 2θs = 37°09'18.55", T = 250 tan(Ac/2) = 84.025, D = 250 Ac = 162.120.
         For Each r In {rows(eixo + 6), rows(eixo + 7)}
             Assert.Equal({"60", "6°52'31.78"""}, r.Skip(2).Take(2))
             Assert.Equal({59.914, 2.398, 40.03, 20.027}, r.Skip(4).Take(4).Select(Function(v) Math.Round(CDbl(v), 3)))
         Next
-        Assert.Equal({"2", "37°09'18.55"""}, rows(eixo + 6).Take(2))
+        Assert.Equal({"2", "50°54'22.11"""}, rows(eixo + 6).Take(2))
+        Assert.Equal("37°09'18.55""", rows(eixo + 6)(10))
         Assert.Equal({250, 84.025, 162.12}, {9, 11, 12}.Select(Function(j) Math.Round(CDbl(rows(eixo + 6)(j)), 3)))
     End Sub
 

@@ -296,9 +296,15 @@ Namespace Autodesk.AECC.Interop.Land
             UpdateEnd()
         End Sub
 
+        ''' <summary>The spiral-curve-spiral group the arc belongs to, if any.</summary>
+        Friend Property Group As AeccAlignmentSCSGroup
+
+        ''' <summary>The turn between the tangents either side of the curve: the arc's Delta, plus
+        ''' both spirals' Deltas in a spiral-curve-spiral group.</summary>
         Public ReadOnly Property DeflectedAngle As Double
             Get
-                Return Delta
+                If Group Is Nothing Then Return Delta
+                Return Delta + Group.SpiralIn.Delta + Group.SpiralOut.Delta
             End Get
         End Property
 
@@ -412,6 +418,7 @@ Namespace Autodesk.AECC.Interop.Land
         Friend Sub New(ByVal spiralIn As AeccAlignmentSpiral, ByVal arc As AeccAlignmentArc, ByVal spiralOut As AeccAlignmentSpiral)
             MyBase.New(AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup, spiralIn.StartingStation, spiralIn.StartEasting, spiralIn.StartNorthing, spiralIn.StartDirection, 0)
             _SpiralIn = spiralIn : _Arc = arc : _SpiralOut = spiralOut
+            arc.Group = Me
             Length = spiralIn.Length + arc.Length + spiralOut.Length
             UpdateEnd()
         End Sub
