@@ -352,7 +352,7 @@ Module Util
         Dim dcInteger As Integer
         Dim leitor As String
         Dim leitor2 As String
-        valor = valor.Replace("ListViewSubItem: {", "")
+        valor = valor.Replace("ListViewSubItem: {", "").Replace("}", "")
 
         ' CInt rounds the increment to a whole number before the multiplication.
         dcInteger = CInt(oAlignment.StationIndexIncrement)
@@ -375,9 +375,9 @@ Module Util
 
         Next
         If verificarMais Then
-            ' The length tamanho - pos leaves off the last character, which is the closing "}" of
-            ' ListViewSubItem text. Input without it loses its final digit.
-            posReal_Dec = Mid(valor, pos, tamanho - pos)
+            ' The offset is the whole rest after the "+" (a ListViewSubItem's closing "}" was
+            ' stripped with its prefix).
+            posReal_Dec = Mid(valor, pos, tamanho - pos + 1)
         End If
 
 
