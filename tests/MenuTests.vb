@@ -15,6 +15,8 @@ Public Class MenuTests
         key.SetValue("AllUsersRootFolder", root & "/")
         Try
             Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.criaMenu()
+            ' The folder may also be written without its trailing separator.
+            key.SetValue("AllUsersRootFolder", root)
             Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.criaMenu()
         Finally
             If installed IsNot Nothing Then key.SetValue("AllUsersRootFolder", installed)

@@ -79,6 +79,7 @@ Namespace C3DDLL
                 RSK = RK.OpenSubKey(Key)
                 If Not RSK Is Nothing Then
                     result = RSK.GetValue(ValueName)
+                    RSK.Close()
                 End If
             Catch Ex As Exception
                 ErrInfo = Ex.Message
@@ -231,14 +232,13 @@ Namespace C3DDLL
 
                 Else
                     MsgBox("Erro na leitura das variaveis de registro")
-                    ' This returns Nothing, which VB compares equal to "", so criaMenu's check
-                    ' treats it like success and continues.
-                    Exit Function
+                    ' The read's error goes back, so criaMenu stops too.
+                    Return strRoot
                 End If
 
 
                 Dim i As Integer = 0
-                Dim toolboxfile As String = Parte & "enu\Data\ToolBox\ToolBoxCfg.xml"
+                Dim toolboxfile As String = Parte & "\enu\Data\ToolBox\ToolBoxCfg.xml"
                 Dim ToolboxDoc As System.Xml.XmlDocument = New Xml.XmlDocument
                 ToolboxDoc.Load(toolboxfile)
 
