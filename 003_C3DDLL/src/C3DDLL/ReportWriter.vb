@@ -319,10 +319,13 @@ Namespace C3DDLL
                 Return ex.Message
             Finally
                 ' Alerts are off so that Save, Close and Quit run without a dialog. This block
-                ' runs even after a caught exception, so a partly written table is still saved.
+                ' runs even after a caught exception, so a partly written table is still saved;
+                ' a report that could not be opened has no workbook to save.
                 excelApp.DisplayAlerts = False
-                excelWorkBook.Save()
-                excelWorkBook.Close()
+                If Not excelWorkBook Is Nothing Then
+                    excelWorkBook.Save()
+                    excelWorkBook.Close()
+                End If
                 excelApp.Quit()
 
                 releaseObject(excelApp)
@@ -525,8 +528,10 @@ Namespace C3DDLL
             Finally
 
                 excelApp.DisplayAlerts = False
-                excelWorkBook.Save()
-                excelWorkBook.Close()
+                If Not excelWorkBook Is Nothing Then
+                    excelWorkBook.Save()
+                    excelWorkBook.Close()
+                End If
                 excelApp.Quit()
 
                 releaseObject(excelApp)
@@ -615,8 +620,10 @@ Namespace C3DDLL
                 Return ex.Message
             Finally
                 excelApp.DisplayAlerts = False
-                excelWorkBook.Save()
-                excelWorkBook.Close()
+                If Not excelWorkBook Is Nothing Then
+                    excelWorkBook.Save()
+                    excelWorkBook.Close()
+                End If
                 excelApp.Quit()
 
                 releaseObject(excelApp)
@@ -789,8 +796,10 @@ Namespace C3DDLL
                 Return ex.Message
             Finally
                 excelApp.DisplayAlerts = False
-                excelWorkBook.Save()
-                excelWorkBook.Close()
+                If Not excelWorkBook Is Nothing Then
+                    excelWorkBook.Save()
+                    excelWorkBook.Close()
+                End If
                 excelApp.Quit()
 
                 releaseObject(excelApp)
@@ -956,8 +965,10 @@ Namespace C3DDLL
                 Return ex.Message
             Finally
                 excelApp.DisplayAlerts = False
-                excelWorkBook.Save()
-                excelWorkBook.Close()
+                If Not excelWorkBook Is Nothing Then
+                    excelWorkBook.Save()
+                    excelWorkBook.Close()
+                End If
                 excelApp.Quit()
 
                 releaseObject(excelApp)
@@ -1014,8 +1025,10 @@ Namespace C3DDLL
                 Return lastrow
             Finally
                 excelApp.DisplayAlerts = False
-                excelWorkBook.Save()
-                excelWorkBook.Close()
+                If Not excelWorkBook Is Nothing Then
+                    excelWorkBook.Save()
+                    excelWorkBook.Close()
+                End If
                 excelApp.Quit()
 
                 releaseObject(excelApp)
