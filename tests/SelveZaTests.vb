@@ -29,6 +29,24 @@ Public Class SelveZaTests
     End Sub
 
     <Fact>
+    Public Sub SampleLinesOutsideTheCorridorAreLeftOut()
+        ' The corridor ends at 50: the sample lines at 60 and 80 have no links, and must not be
+        ' reported with those of 40.
+        Dim folder As String = OpenDrawing("selveza.xml")
+        Dim drawing As String = IO.Path.Combine(folder, "selveza.xml")
+        IO.File.WriteAllText(drawing, IO.File.ReadAllText(drawing).Replace("EndStation=""100""", "EndStation=""50"""))
+        Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.Open(drawing)
+        Call New Global.C3DDLL.C3DDLL.DLLC3DDLLApp().Initialize()
+        RunCommand("SELVEZA", Sub(f)
+                                  Click(f, "Button_AddLink")
+                                  Click(f, "Button_CreateReport")
+                              End Sub, GetType(Global.SelveZa.SelveZaCommands))
+        Dim html As String = IO.File.ReadAllText(IO.Path.Combine(folder, "NotasServico.html"))
+        Dim stations = Regex.Matches(html, "<td[^>]*>\s*(\d+\+\d+\.\d+)\s*</td>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value)
+        Assert.Equal({"0+0.000", "1+0.000", "2+0.000"}, stations)
+    End Sub
+
+    <Fact>
     Public Sub DrawingWithoutCorridorsGivesTheCommandsMessage()
         OpenDrawing("drawing.xml")
         Call New Global.C3DDLL.C3DDLL.DLLC3DDLLApp().Initialize()

@@ -171,13 +171,14 @@ Friend Class NSTabela_ExtractData
 
             ' On Error Resume Next stays in force for the rest of ExtractData, across every later
             ' sample line and the loops after it. A failing call skips only its own statement, so
-            ' a variable declared outside the loop, such as elevacao or listLink, keeps the value
-            ' from the previous sample line.
+            ' a sample line whose elevation or links cannot be read is left out here instead of
+            ' keeping elevacao and listLink from the previous sample line.
             On Error Resume Next
             elevacao = oBaseline.Profile.ElevationAt(station)
 
             listLink = oBaseline(station).GetLinksByCode(sCodeName)
             listLink_2 = oBaseline(station).GetLinks()
+            If Err.Number <> 0 Then Continue While
 
 
             slopeStakeInfo.CenterLineInfo.Fill("CL", 0, elevacao, "")
