@@ -47,6 +47,23 @@ Public Class SelveZaTests
     End Sub
 
     <Fact>
+    Public Sub AReportThatCannotBeSavedIsToldAndEndsTheProgress()
+        Dim folder As String = OpenDrawing("selveza.xml")
+        Call New Global.C3DDLL.C3DDLL.DLLC3DDLLApp().Initialize()
+        Dim bar As Windows.Forms.ProgressBar = Nothing
+        Dim path As String = IO.Path.Combine(folder, "missing", "NotasServico.html")
+        RunCommand("SELVEZA", Sub(f)
+                                  Click(f, "Button_AddLink")
+                                  Control(Of Windows.Forms.TextBox)(f, "TextBox_SaveReport").Text = path
+                                  Click(f, "Button_CreateReport")
+                                  bar = Control(Of Windows.Forms.ProgressBar)(f, "ProgressBar_Creating")
+                              End Sub, GetType(Global.SelveZa.SelveZaCommands))
+        Assert.False(IO.File.Exists(path))
+        Assert.Contains(Messages, Function(m) m.Contains(path))
+        Assert.Equal(bar.Maximum, bar.Value)
+    End Sub
+
+    <Fact>
     Public Sub DrawingWithoutCorridorsGivesTheCommandsMessage()
         OpenDrawing("drawing.xml")
         Call New Global.C3DDLL.C3DDLL.DLLC3DDLLApp().Initialize()

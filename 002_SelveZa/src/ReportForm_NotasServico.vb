@@ -840,6 +840,8 @@ Label_NullReturn:
             WriteHtmlReport(sRandomTempPath)
             ReportConverter.GenerateReportFileFromHTML(sRandomTempPath, ctlSaveReport.SavePath, ctlSaveReport.ReportFileType)
         Catch ex As Exception
+            ctlProgressBar.ProgressEnd()
+            ReportUtilities.ACADMsgBox(ex.Message, Nothing, MsgBoxStyle.OkOnly)
             Exit Sub
         End Try
 
