@@ -458,8 +458,9 @@ Label_NullReturn:
         Dim iCorridor As AeccCorridor
         For Each iCorridor In DLLC3DDLLApp.AeccXRoadwayDocument.Corridors
             ' The picked entity is matched to the COM corridor by comparing its COM ObjectID with
-            ' the managed id's OldIdPtr as Int32. No match leaves oCorridor as Nothing.
-            If (iCorridor.ObjectID = oPromptEntityResult.ObjectId.OldIdPtr.ToInt32()) Then
+            ' the managed id's OldIdPtr as Int64, which holds a 64-bit session's pointer. No match
+            ' leaves oCorridor as Nothing.
+            If (iCorridor.ObjectID = oPromptEntityResult.ObjectId.OldIdPtr.ToInt64()) Then
                 oCorridor = iCorridor
                 Exit For
             End If
@@ -636,7 +637,7 @@ Label_NullReturn:
             ocCol = ocCol + 1
             dadosFinais(iRow, ocCol) = entity.este
             ocCol = ocCol + 1
-            dadosFinais(iRow, ocCol) = entity.CenterLineInfo.mElevationString.Substring(0, entity.CotaPavimento.mElevationString.Length - 1)
+            dadosFinais(iRow, ocCol) = entity.CenterLineInfo.mElevationString.Substring(0, entity.CenterLineInfo.mElevationString.Length - 1)
             ocCol = ocCol + 1
             dadosFinais(iRow, ocCol) = entity.CotaTerreno.mElevationString.Substring(0, entity.CotaTerreno.mElevationString.Length - 1)
             ocCol = ocCol + 1
@@ -712,7 +713,7 @@ Label_NullReturn:
         oHtmlWriter.AddAttribute(HtmlTextWriterAttribute.Colspan, "9")
         oHtmlWriter.RenderTd("Eixo", False, "center", Nothing, Nothing, Nothing, Nothing, Nothing)
         oHtmlWriter.AddAttribute(HtmlTextWriterAttribute.Width, "35%")
-        oHtmlWriter.AddAttribute(HtmlTextWriterAttribute.Colspan, CStr(NSTabela_ExtractData.rightCorridorLinks.Count * 3))
+        oHtmlWriter.AddAttribute(HtmlTextWriterAttribute.Colspan, CStr((NSTabela_ExtractData.rightCorridorLinks.Count - 1) * 3))
         oHtmlWriter.RenderTd("Lado Direito", False, "center", Nothing, Nothing, Nothing, Nothing, Nothing)
         oHtmlWriter.TrEnd()
         'colunas
