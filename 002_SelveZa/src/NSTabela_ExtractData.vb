@@ -319,7 +319,7 @@ Friend Class NSTabela_ExtractData
                                 Dim foundIndex As Integer = leftCorridorLinks.LastIndexOf(currectPD.mCodes)
 
                                 'check which is more distance from center
-                                If (currectPD.mOffsetValue > leftCorridorData(foundIndex)) Then
+                                If (currectPD.mOffsetValue < leftCorridorData(foundIndex)) Then
                                     leftCorridorData(foundIndex) = currectPD.mOffsetValue
                                 End If
                             End If
@@ -901,9 +901,9 @@ Friend Class NSTabela_ExtractData
             ElseIf anType = StakeAngleType.TURNED_MINUS Then
                 dAngle = dBackDir - dStakeDir
             ElseIf anType = StakeAngleType.DEFLECT_PLUS Then
-                dAngle = dStakeDir + dBackDir
+                dAngle = dStakeDir - dBackDir - Math.PI
             ElseIf anType = StakeAngleType.DEFLECT_MINUS Then
-                dAngle = -dStakeDir - dBackDir
+                dAngle = dBackDir - dStakeDir - Math.PI
             End If
             dAngle = Formata.AdjustAngle2PI(dAngle)
         End If
