@@ -64,6 +64,31 @@ Public Class SelveZaTests
     End Sub
 
     <Fact>
+    Public Sub ACodeOffTheCentrelineReportsAllItsPointsWithTheirOwnSlopes()
+        ' Talude links 2 m out at -50% from both edges (3.5 m, 102.555 at 40): no point is on the
+        ' centreline, the first right point is kept, and its slope is not taken from the far left.
+        Dim folder As String = OpenDrawing("selveza.xml")
+        Dim drawing As String = IO.Path.Combine(folder, "selveza.xml")
+        Dim talude As String = "PointCode=""Borda{0}"" /><AeccRoadwayLink Code=""Talude"" Width=""2"" Slope=""-0.5"" PointCode=""Pe{0}"" />"
+        IO.File.WriteAllText(drawing, IO.File.ReadAllText(drawing).Replace("PointCode=""BordaD"" />", String.Format(talude, "D")).
+                                 Replace("PointCode=""BordaE"" />", String.Format(talude, "E")))
+        Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.Open(drawing)
+        Call New Global.C3DDLL.C3DDLL.DLLC3DDLLApp().Initialize()
+        RunCommand("SELVEZA", Sub(f)
+                                  Control(Of Windows.Forms.ComboBox)(f, "Combo_Link").SelectedItem = "Talude"
+                                  Click(f, "Button_AddLink")
+                                  Click(f, "Button_CreateReport")
+                              End Sub, GetType(Global.SelveZa.SelveZaCommands))
+        Dim html As String = IO.File.ReadAllText(IO.Path.Combine(folder, "NotasServico.html"))
+        Dim rows = Regex.Matches(html, "<tr>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match)().Select(
+            Function(r) Regex.Matches(r.Value, "<td[^>]*>(.*?)</td>").Cast(Of Match)().Select(
+                Function(c) Net.WebUtility.HtmlDecode(c.Groups(1).Value).Trim()).ToArray()).ToArray()
+        Assert.Equal({"-5.500", "101.555", "-50.00", "-3.500", "102.555", "0.00",
+                      "2+0.000", "", "", "0°00'00""", "1040", "1000", "102.625", "100.400", "2.225",
+                      "3.500", "102.555", "0.00", "5.500", "101.555", "-50.00"}, rows(5))
+    End Sub
+
+    <Fact>
     Public Sub DrawingWithoutCorridorsGivesTheCommandsMessage()
         OpenDrawing("drawing.xml")
         Call New Global.C3DDLL.C3DDLL.DLLC3DDLLApp().Initialize()

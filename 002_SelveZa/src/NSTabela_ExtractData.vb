@@ -380,8 +380,11 @@ Friend Class NSTabela_ExtractData
             terminalPointGroup = slopeStakeInfo.RightDatas(0.0)
 
             ' terminalPointGroup is passed ByRef, so after the left pass it holds the last left
-            ' point in key order, and the right pass computes its first slope from that point.
+            ' point in key order, the farthest one. It is cleared for the right pass, whose first
+            ' point (the centreline point, or the nearest right point when none is on it) then
+            ' gets no slope instead of one taken from that far left point.
             formatPointDatasT(slopeStakeInfo.LeftDatas, slopeStakeInfo.LeftEndInfo, terminalPointGroup)
+            terminalPointGroup = Nothing
             formatPointDatasT(slopeStakeInfo.RightDatas, slopeStakeInfo.RightEndInfo, terminalPointGroup)
 
             ' Only the first section for a raw station is stored, and only if at least one side
@@ -442,6 +445,12 @@ Friend Class NSTabela_ExtractData
         Next
 
         ordenaArrays()
+        ' The table takes index 0 of the right lists for the centreline point, shown in the axis
+        ' columns, and leaves it out; a code with no point on the centreline gets an empty entry
+        ' there, so that its first right point keeps its columns.
+        If rightCorridorData.Count = 0 OrElse rightCorridorData(0) <> 0 Then
+            rightCorridorLinks.Insert(0, "") : rightCorridorData.Insert(0, 0.0)
+        End If
 
         Return True
     End Function
