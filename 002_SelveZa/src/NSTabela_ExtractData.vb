@@ -171,13 +171,14 @@ Friend Class NSTabela_ExtractData
 
             ' On Error Resume Next stays in force for the rest of ExtractData, across every later
             ' sample line and the loops after it. A failing call skips only its own statement, so
-            ' a variable declared outside the loop, such as elevacao or listLink, keeps the value
-            ' from the previous sample line.
+            ' a sample line whose elevation or links cannot be read is left out here instead of
+            ' keeping elevacao and listLink from the previous sample line.
             On Error Resume Next
             elevacao = oBaseline.Profile.ElevationAt(station)
 
             listLink = oBaseline(station).GetLinksByCode(sCodeName)
             listLink_2 = oBaseline(station).GetLinks()
+            If Err.Number <> 0 Then Continue While
 
 
             slopeStakeInfo.CenterLineInfo.Fill("CL", 0, elevacao, "")
@@ -318,7 +319,7 @@ Friend Class NSTabela_ExtractData
                                 Dim foundIndex As Integer = leftCorridorLinks.LastIndexOf(currectPD.mCodes)
 
                                 'check which is more distance from center
-                                If (currectPD.mOffsetValue > leftCorridorData(foundIndex)) Then
+                                If (currectPD.mOffsetValue < leftCorridorData(foundIndex)) Then
                                     leftCorridorData(foundIndex) = currectPD.mOffsetValue
                                 End If
                             End If
@@ -379,8 +380,11 @@ Friend Class NSTabela_ExtractData
             terminalPointGroup = slopeStakeInfo.RightDatas(0.0)
 
             ' terminalPointGroup is passed ByRef, so after the left pass it holds the last left
-            ' point in key order, and the right pass computes its first slope from that point.
+            ' point in key order, the farthest one. It is cleared for the right pass, whose first
+            ' point (the centreline point, or the nearest right point when none is on it) then
+            ' gets no slope instead of one taken from that far left point.
             formatPointDatasT(slopeStakeInfo.LeftDatas, slopeStakeInfo.LeftEndInfo, terminalPointGroup)
+            terminalPointGroup = Nothing
             formatPointDatasT(slopeStakeInfo.RightDatas, slopeStakeInfo.RightEndInfo, terminalPointGroup)
 
             ' Only the first section for a raw station is stored, and only if at least one side
@@ -441,6 +445,12 @@ Friend Class NSTabela_ExtractData
         Next
 
         ordenaArrays()
+        ' The table takes index 0 of the right lists for the centreline point, shown in the axis
+        ' columns, and leaves it out; a code with no point on the centreline gets an empty entry
+        ' there, so that its first right point keeps its columns.
+        If rightCorridorData.Count = 0 OrElse rightCorridorData(0) <> 0 Then
+            rightCorridorLinks.Insert(0, "") : rightCorridorData.Insert(0, 0.0)
+        End If
 
         Return True
     End Function
@@ -900,9 +910,9 @@ Friend Class NSTabela_ExtractData
             ElseIf anType = StakeAngleType.TURNED_MINUS Then
                 dAngle = dBackDir - dStakeDir
             ElseIf anType = StakeAngleType.DEFLECT_PLUS Then
-                dAngle = dStakeDir + dBackDir
+                dAngle = dStakeDir - dBackDir - Math.PI
             ElseIf anType = StakeAngleType.DEFLECT_MINUS Then
-                dAngle = -dStakeDir - dBackDir
+                dAngle = dBackDir - dStakeDir - Math.PI
             End If
             dAngle = Formata.AdjustAngle2PI(dAngle)
         End If
