@@ -40,4 +40,29 @@ Public Class NotaDeServicoTests
         Assert.Equal(24, layouts(0).Elements().Count())
     End Sub
 
+    Private Function SavedLayouts(ByVal folder As String) As List(Of XElement)
+        Dim saved As String = IO.Path.Combine(folder, "saved.xml")
+        Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.SaveAs(saved)
+        Return XDocument.Load(saved).Root.Element("Layouts").Elements().ToList()
+    End Function
+
+    <Fact>
+    Public Sub CriarRelatorioAgainReusesTheLayoutsItMade()
+        Dim folder As String = OpenDrawing("corridor.xml")
+        For run As Integer = 1 To 2
+            RunCommand("NOTADESERVICO", Sub(f)
+                                            Control(Of TextBox)(f, "EndStaEdit").Text = "1+00.000"
+                                            Control(Of TextBox)(f, "TituloProjetoEdit").Text = "Run " & run
+                                            Control(Of TextBox)(f, "TemplateEdit").Text = "NS-A4"
+                                            Control(Of TextBox)(f, "PrefixoEdit").Text = "NS"
+                                            Click(f, "ExecuteButton")
+                                        End Sub)
+        Next
+        Dim layouts = SavedLayouts(folder)
+        Assert.Equal({"Model", "NS_E0", "NS_E1"}, layouts.Select(Function(l) l.@Name))
+        ' Each is drawn again, keeping one viewport on its section.
+        Assert.Equal({"106,0,0", "106,10.4,0"}, layouts.Skip(1).Select(Function(l) l.Elements("AcadPViewport").Single().@ViewCenter))
+        Assert.All(layouts.Skip(1), Sub(l) Assert.Contains("Run 2", l.Elements("AcadMText").Select(Function(t) t.@TextString)))
+    End Sub
+
 End Class

@@ -123,10 +123,10 @@ Module DataExtractorNotaDeServico
         Dim numeroViewports As Integer
 
         appAc = Application.AcadApplication
-        'metodo para contar o número de viewports e pegar as ultimas criadas.
-        numeroViewports = appAc.ActiveDocument.PaperSpace.Count
 
         appAc.ActiveDocument.ActiveLayout = appAc.ActiveDocument.Layouts.Item(nome)
+        'metodo para contar o número de viewports e pegar as ultimas criadas.
+        numeroViewports = appAc.ActiveDocument.PaperSpace.Count
         ' Make the active space the document's PaperSpace
         appAc.ActiveDocument.ActiveSpace = AcActiveSpace.acPaperSpace
         ' Delete cannot act on entities of a locked layer; only the active layer is unlocked here.
@@ -301,13 +301,12 @@ Module DataExtractorNotaDeServico
                 Dim novoOffset As Integer
                 Dim layoutExiste As Boolean = False
                 Dim nomeLayout As String
-                nomeLayout = sampleline.Name
+                nomeLayout = txtPrefixo & "_" & sampleline.Name
                 Dim nomeMidia As String
                 Dim dElevMax As Double
                 Dim dElevMin As Double
 
-                ' Reuse checks the bare sample-line name, while new layouts are created as
-                ' prefix_name. Only an unprefixed match is reused.
+                ' A layout already named prefix_name, as an earlier run made it, is reused.
                 For contaLayout As Integer = 0 To objDoc.Layouts.count - 1
                     If objDoc.Layouts(contaLayout).Name = nomeLayout Then
                         layoutExiste = True
@@ -315,8 +314,9 @@ Module DataExtractorNotaDeServico
                     End If
                 Next
                 If Not layoutExiste Then
-                    nomeLayout = txtPrefixo & "_" & nomeLayout
                     oLayout = objDoc.Layouts.Add(nomeLayout)
+                Else
+                    oLayout = objDoc.Layouts(nomeLayout)
                 End If
 
                 ' The plot device is set before GetPaperMargins, because the paper margins come
@@ -326,17 +326,17 @@ Module DataExtractorNotaDeServico
                 nomeMidia = objDoc.Layouts(nomeLayout).ConfigName
 
                 ' Any plot rotation other than 90 degrees is set to 90, with a regen after each
-                ' change. This reads ActiveLayout, not necessarily nomeLayout.
-                If objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac0degrees Then
-                    objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                ' change.
+                If oLayout.PlotRotation = AcPlotRotation.ac0degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     objDoc.Regen(AcRegenType.acAllViewports)
                 End If
-                If objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac180degrees Then
-                    objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                If oLayout.PlotRotation = AcPlotRotation.ac180degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     objDoc.Regen(AcRegenType.acAllViewports)
                 End If
-                If objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac270degrees Then
-                    objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                If oLayout.PlotRotation = AcPlotRotation.ac270degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     objDoc.Regen(AcRegenType.acAllViewports)
                 End If
 
