@@ -65,4 +65,24 @@ Public Class NotaDeServicoTests
         Assert.All(layouts.Skip(1), Sub(l) Assert.Contains("Run 2", l.Elements("AcadMText").Select(Function(t) t.@TextString)))
     End Sub
 
+    <Fact>
+    Public Sub SampleLinesWithoutASectionViewGetNoLayout()
+        Dim folder As String = OpenDrawing("corridor.xml")
+        RunCommand("NOTADESERVICO", Sub(f)
+                                        Control(Of ComboBox)(f, "SampleLineGroupCombo").SelectedIndex = 1
+                                        Control(Of TextBox)(f, "StartStaEdit").Text = "1+00.000"
+                                        Control(Of TextBox)(f, "TemplateEdit").Text = "NS-A4"
+                                        Control(Of TextBox)(f, "PrefixoEdit").Text = "NS"
+                                        Click(f, "ExecuteButton")
+                                    End Sub)
+        ' Parcial from station 20: P0 (station 0, before it) and P2 (25) have no section view; P1
+        ' (20) and P3 (40) are drawn from their own sections.
+        Dim layouts = SavedLayouts(folder)
+        Assert.Equal({"Model", "NS_P1", "NS_P3"}, layouts.Select(Function(l) l.@Name))
+        Assert.Equal({"1+00.000", "2+00.000"}, layouts.Skip(1).Select(Function(l) l.Elements("AcadMText").First().@TextString))
+        Assert.Equal({"206,10.4,0", "206,20.8,0"}, layouts.Skip(1).Select(Function(l) l.Elements("AcadPViewport").Single().@ViewCenter))
+        Assert.Equal({"204,11.4,0>204,13.4,0", "202,12.4,0>202,7.4,0", "208,11.4,0>208,16.4,0", "211,12.9,0>211,10.9,0", "204,21.8,0>204,23.8,0"},
+                     layouts(0).Elements("AcadLine").Select(Function(m) m.@StartPoint & ">" & m.@EndPoint))
+    End Sub
+
 End Class

@@ -164,9 +164,8 @@ Module DataExtractorNotaDeServico
                                 ByVal txtPrefixo As String, _
                                 ByVal qtdeSampleLines As Double) As Boolean
 
-        ' With qtdeSampleLines = 0 the Double division yields infinity, and CInt throws an
-        ' OverflowException.
-        Dim numeroSampleLines As Integer = CInt(1000 / qtdeSampleLines)
+        ' With qtdeSampleLines = 0 (no sample line has a section view) it is 0.
+        Dim numeroSampleLines As Integer = If(qtdeSampleLines = 0, 0, CInt(1000 / qtdeSampleLines))
         Dim controlaBlocoPrincipal As Boolean
         Dim xTextoNS As Double
         Dim yTextoNS As Double
@@ -248,7 +247,6 @@ Module DataExtractorNotaDeServico
         For Each sampleline As AeccSampleLine In oSampleLineGroups.SampleLines
             If sampleline.Station >= stationStart And sampleline.Station <= stationEnd Then
 
-                oAeccSampleLines.Item(0).SectionViews.Item(0).GetBoundingBox(firstObject, secondObject)
                 qtdeLinhasSectionView = oAeccSampleLines.Item(linhaSectionView).SectionViews.Count
                 sampleline.GetBoundingBox(limiteInferior, limiteSuperior)
 
@@ -261,6 +259,7 @@ Module DataExtractorNotaDeServico
                 If qtdeLinhasSectionView = 0 Then
                     GoTo proximaSampleline
                 End If
+                oAeccSampleLines.Item(linhaSectionView).SectionViews.Item(0).GetBoundingBox(firstObject, secondObject)
                 xPonteira = matrizPontoCota(i, 194) + (-1 * matrizPontoCota(i, 195))
 
                 Dim secondaryView As Boolean
@@ -649,7 +648,7 @@ Module DataExtractorNotaDeServico
                 ' labels.
                 table.SetCellValue(0, contaRow - 1, 33)
 
-                linhaCalculo = linhaSectionView
+                linhaCalculo = i
                 LeftSearch = False
                 RightSearch = False
                 secondaryView = False
@@ -862,12 +861,15 @@ Module DataExtractorNotaDeServico
                 objDoc.Regen(AcRegenType.acAllViewports)
             End If
 
-            i = i + 1
+            ' matrizPontoCota has a row only for each sample line with a section view.
+            If sampleline.SectionViews.Count <> 0 Then
+                i = i + 1
+            End If
+proximaSampleline:
             linhaSectionView = linhaSectionView + 1
         Next
         coluna = coluna + 1
 
-proximaSampleline:
         Return controlaBlocoPrincipal
     End Function
 
@@ -1111,9 +1113,8 @@ proximaSampleline:
                     matrizPontoCota(countLines, 202) = sampleLine.SectionViews.Item(0).ElevationMin
                     matrizPontoCota(countLines, 203) = sampleLine.SectionViews.Item(0).LengthRight
                     matrizPontoCota(countLines, 204) = sampleLine.SectionViews.Item(0).LengthLeft
-                    ' A row is written only for sample lines with a section view. montaLayout
-                    ' reads row i for the i-th sample line of the whole group, so rows line up
-                    ' only while every earlier sample line has a section view.
+                    ' A row is written only for sample lines with a section view; montaLayout
+                    ' moves to the next row only after such a sample line.
                     countLines = countLines + 1
 
                     ' The end info uses the last two points of each sorted walk. With only one
