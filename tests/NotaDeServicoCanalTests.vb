@@ -17,7 +17,7 @@ Public Class NotaDeServicoCanalTests
         Assert.Equal({"Estaca:", "1+00.000"}, rows(3))
         Assert.Equal({"Código", "C1.00", "Crista", "Pe", "EIXO", "Fundo", "Pe", "Crista", "C1.50"}, rows(4))
         Assert.Equal({"Afastamento", "@2.00", "-4,000", "-2,000", "", "0,000", "2,000", "5,000", "@3.00"}, rows(5))
-        Assert.Equal({"Cota", "1:-0.50", "101,400", "100,400", "", "100,400", "100,400", "101,900", "1:-0.50"}, rows(6))
+        Assert.Equal({"Cota", "1:0.50", "101,400", "100,400", "", "100,400", "100,400", "101,900", "1:0.50"}, rows(6))
         Assert.Equal({"Inclinação", "", "1:0.50", "0.00%", "", "0,00", "0.00%", "1:0.50"}, rows(7))
         ' Station 40 (assembly B, no left bank): its EIXO lines up with station 20's.
         Assert.Equal({"Estaca:", "2+00.000"}, rows(8))

@@ -1181,7 +1181,7 @@ proximaSampleline:
         End If
 
         colData(nOffsetIndex) = "@" & Format(Math.Abs(lastOff - last2Off), "0.00")
-        colData(nElevIndex) = GetSlopeData(last2Off, lastOff, last2Elev, lastElev)
+        colData(nElevIndex) = GetSlopeData(lastOff, last2Off, lastElev, last2Elev)
         GetEndColumInfo = colData
     End Function
 
