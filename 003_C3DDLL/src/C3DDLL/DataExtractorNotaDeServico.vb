@@ -401,9 +401,7 @@ Module DataExtractorNotaDeServico
                 objPViewport.Document.Activate()
 
                 ' xPonteira is column 194 minus column 195. escalaAux is 1000 divided by the ratio
-                ' in the label, for example 1000/500 = 2 for "1:500". Above 240 no branch matches,
-                ' and escalaAux and escala keep the previous section's values, or 0 and Nothing on
-                ' the first section.
+                ' in the label, for example 1000/500 = 2 for "1:500". Above 180 it is 1:1000.
                 If xPonteira <= 50 Then
                     escalaAux = 5
                     escala = "1:200"
@@ -413,7 +411,7 @@ Module DataExtractorNotaDeServico
                 ElseIf xPonteira > 120 And xPonteira <= 180 Then
                     escalaAux = 4 / 3
                     escala = "1:750"
-                ElseIf xPonteira > 180 And xPonteira <= 240 Then
+                Else
                     escalaAux = 1
                     escala = "1:1000"
                 End If
@@ -538,7 +536,7 @@ Module DataExtractorNotaDeServico
                 ptMaior(2) = 0
 
                 ' Column 200 is the section elevation at offset 0. txt5 below shows column 205,
-                ' the right point found at offset exactly 0.
+                ' the right point found at offset exactly 0, or else the profile elevation.
                 Dim txt7 As AcadMText = objDoc.PaperSpace.AddMText(ptMaior, 17, Format(matrizPontoCota(i, 200), "#0.000"))
                 txt7.Height = 1.5
                 txt7.StyleName = "ARIAL"
@@ -958,6 +956,7 @@ proximaSampleline:
                     lastOff = 0.0#
                     lastElevRight = designProf
                     lastOffRight = 0.0#
+                    elevacaoEixo = designProf
                     columnCont = 0
 
                     sampleLine.SectionViews.Item(0).GetBoundingBox(firstObject, secondObject)
@@ -1075,8 +1074,8 @@ proximaSampleline:
                             matrizPontoCota(countLines, columnCont) = lastOffRight
                             columnCont = columnCont + 1
                             matrizPontoCota(countLines, columnCont) = lastElevRight
-                            ' If no right point has offset exactly 0, elevacaoEixo keeps the
-                            ' previous section's value, or 0 on the first section.
+                            ' If no right point has offset exactly 0, elevacaoEixo stays the
+                            ' profile elevation.
                             If lastOffRight = 0 Then
                                 elevacaoEixo = lastElevRight
                             End If
