@@ -123,10 +123,10 @@ Module DataExtractorNotaDeServico
         Dim numeroViewports As Integer
 
         appAc = Application.AcadApplication
-        'metodo para contar o número de viewports e pegar as ultimas criadas.
-        numeroViewports = appAc.ActiveDocument.PaperSpace.Count
 
         appAc.ActiveDocument.ActiveLayout = appAc.ActiveDocument.Layouts.Item(nome)
+        'metodo para contar o número de viewports e pegar as ultimas criadas.
+        numeroViewports = appAc.ActiveDocument.PaperSpace.Count
         ' Make the active space the document's PaperSpace
         appAc.ActiveDocument.ActiveSpace = AcActiveSpace.acPaperSpace
         ' Delete cannot act on entities of a locked layer; only the active layer is unlocked here.
@@ -164,9 +164,8 @@ Module DataExtractorNotaDeServico
                                 ByVal txtPrefixo As String, _
                                 ByVal qtdeSampleLines As Double) As Boolean
 
-        ' With qtdeSampleLines = 0 the Double division yields infinity, and CInt throws an
-        ' OverflowException.
-        Dim numeroSampleLines As Integer = CInt(1000 / qtdeSampleLines)
+        ' With qtdeSampleLines = 0 (no sample line has a section view) it is 0.
+        Dim numeroSampleLines As Integer = If(qtdeSampleLines = 0, 0, CInt(1000 / qtdeSampleLines))
         Dim controlaBlocoPrincipal As Boolean
         Dim xTextoNS As Double
         Dim yTextoNS As Double
@@ -248,7 +247,6 @@ Module DataExtractorNotaDeServico
         For Each sampleline As AeccSampleLine In oSampleLineGroups.SampleLines
             If sampleline.Station >= stationStart And sampleline.Station <= stationEnd Then
 
-                oAeccSampleLines.Item(0).SectionViews.Item(0).GetBoundingBox(firstObject, secondObject)
                 qtdeLinhasSectionView = oAeccSampleLines.Item(linhaSectionView).SectionViews.Count
                 sampleline.GetBoundingBox(limiteInferior, limiteSuperior)
 
@@ -261,6 +259,7 @@ Module DataExtractorNotaDeServico
                 If qtdeLinhasSectionView = 0 Then
                     GoTo proximaSampleline
                 End If
+                oAeccSampleLines.Item(linhaSectionView).SectionViews.Item(0).GetBoundingBox(firstObject, secondObject)
                 xPonteira = matrizPontoCota(i, 194) + (-1 * matrizPontoCota(i, 195))
 
                 Dim secondaryView As Boolean
@@ -301,13 +300,12 @@ Module DataExtractorNotaDeServico
                 Dim novoOffset As Integer
                 Dim layoutExiste As Boolean = False
                 Dim nomeLayout As String
-                nomeLayout = sampleline.Name
+                nomeLayout = txtPrefixo & "_" & sampleline.Name
                 Dim nomeMidia As String
                 Dim dElevMax As Double
                 Dim dElevMin As Double
 
-                ' Reuse checks the bare sample-line name, while new layouts are created as
-                ' prefix_name. Only an unprefixed match is reused.
+                ' A layout already named prefix_name, as an earlier run made it, is reused.
                 For contaLayout As Integer = 0 To objDoc.Layouts.count - 1
                     If objDoc.Layouts(contaLayout).Name = nomeLayout Then
                         layoutExiste = True
@@ -315,8 +313,9 @@ Module DataExtractorNotaDeServico
                     End If
                 Next
                 If Not layoutExiste Then
-                    nomeLayout = txtPrefixo & "_" & nomeLayout
                     oLayout = objDoc.Layouts.Add(nomeLayout)
+                Else
+                    oLayout = objDoc.Layouts(nomeLayout)
                 End If
 
                 ' The plot device is set before GetPaperMargins, because the paper margins come
@@ -326,17 +325,17 @@ Module DataExtractorNotaDeServico
                 nomeMidia = objDoc.Layouts(nomeLayout).ConfigName
 
                 ' Any plot rotation other than 90 degrees is set to 90, with a regen after each
-                ' change. This reads ActiveLayout, not necessarily nomeLayout.
-                If objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac0degrees Then
-                    objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                ' change.
+                If oLayout.PlotRotation = AcPlotRotation.ac0degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     objDoc.Regen(AcRegenType.acAllViewports)
                 End If
-                If objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac180degrees Then
-                    objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                If oLayout.PlotRotation = AcPlotRotation.ac180degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     objDoc.Regen(AcRegenType.acAllViewports)
                 End If
-                If objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac270degrees Then
-                    objDoc.ActiveLayout.PlotRotation = AcPlotRotation.ac90degrees
+                If oLayout.PlotRotation = AcPlotRotation.ac270degrees Then
+                    oLayout.PlotRotation = AcPlotRotation.ac90degrees
                     objDoc.Regen(AcRegenType.acAllViewports)
                 End If
 
@@ -402,9 +401,7 @@ Module DataExtractorNotaDeServico
                 objPViewport.Document.Activate()
 
                 ' xPonteira is column 194 minus column 195. escalaAux is 1000 divided by the ratio
-                ' in the label, for example 1000/500 = 2 for "1:500". Above 240 no branch matches,
-                ' and escalaAux and escala keep the previous section's values, or 0 and Nothing on
-                ' the first section.
+                ' in the label, for example 1000/500 = 2 for "1:500". Above 180 it is 1:1000.
                 If xPonteira <= 50 Then
                     escalaAux = 5
                     escala = "1:200"
@@ -414,7 +411,7 @@ Module DataExtractorNotaDeServico
                 ElseIf xPonteira > 120 And xPonteira <= 180 Then
                     escalaAux = 4 / 3
                     escala = "1:750"
-                ElseIf xPonteira > 180 And xPonteira <= 240 Then
+                Else
                     escalaAux = 1
                     escala = "1:1000"
                 End If
@@ -539,7 +536,7 @@ Module DataExtractorNotaDeServico
                 ptMaior(2) = 0
 
                 ' Column 200 is the section elevation at offset 0. txt5 below shows column 205,
-                ' the right point found at offset exactly 0.
+                ' the right point found at offset exactly 0, or else the profile elevation.
                 Dim txt7 As AcadMText = objDoc.PaperSpace.AddMText(ptMaior, 17, Format(matrizPontoCota(i, 200), "#0.000"))
                 txt7.Height = 1.5
                 txt7.StyleName = "ARIAL"
@@ -649,7 +646,7 @@ Module DataExtractorNotaDeServico
                 ' labels.
                 table.SetCellValue(0, contaRow - 1, 33)
 
-                linhaCalculo = linhaSectionView
+                linhaCalculo = i
                 LeftSearch = False
                 RightSearch = False
                 secondaryView = False
@@ -862,12 +859,15 @@ Module DataExtractorNotaDeServico
                 objDoc.Regen(AcRegenType.acAllViewports)
             End If
 
-            i = i + 1
+            ' matrizPontoCota has a row only for each sample line with a section view.
+            If sampleline.SectionViews.Count <> 0 Then
+                i = i + 1
+            End If
+proximaSampleline:
             linhaSectionView = linhaSectionView + 1
         Next
         coluna = coluna + 1
 
-proximaSampleline:
         Return controlaBlocoPrincipal
     End Function
 
@@ -956,6 +956,7 @@ proximaSampleline:
                     lastOff = 0.0#
                     lastElevRight = designProf
                     lastOffRight = 0.0#
+                    elevacaoEixo = designProf
                     columnCont = 0
 
                     sampleLine.SectionViews.Item(0).GetBoundingBox(firstObject, secondObject)
@@ -1073,8 +1074,8 @@ proximaSampleline:
                             matrizPontoCota(countLines, columnCont) = lastOffRight
                             columnCont = columnCont + 1
                             matrizPontoCota(countLines, columnCont) = lastElevRight
-                            ' If no right point has offset exactly 0, elevacaoEixo keeps the
-                            ' previous section's value, or 0 on the first section.
+                            ' If no right point has offset exactly 0, elevacaoEixo stays the
+                            ' profile elevation.
                             If lastOffRight = 0 Then
                                 elevacaoEixo = lastElevRight
                             End If
@@ -1111,9 +1112,8 @@ proximaSampleline:
                     matrizPontoCota(countLines, 202) = sampleLine.SectionViews.Item(0).ElevationMin
                     matrizPontoCota(countLines, 203) = sampleLine.SectionViews.Item(0).LengthRight
                     matrizPontoCota(countLines, 204) = sampleLine.SectionViews.Item(0).LengthLeft
-                    ' A row is written only for sample lines with a section view. montaLayout
-                    ' reads row i for the i-th sample line of the whole group, so rows line up
-                    ' only while every earlier sample line has a section view.
+                    ' A row is written only for sample lines with a section view; montaLayout
+                    ' moves to the next row only after such a sample line.
                     countLines = countLines + 1
 
                     ' The end info uses the last two points of each sorted walk. With only one
@@ -1180,7 +1180,7 @@ proximaSampleline:
         End If
 
         colData(nOffsetIndex) = "@" & Format(Math.Abs(lastOff - last2Off), "0.00")
-        colData(nElevIndex) = GetSlopeData(last2Off, lastOff, last2Elev, lastElev)
+        colData(nElevIndex) = GetSlopeData(lastOff, last2Off, lastElev, last2Elev)
         GetEndColumInfo = colData
     End Function
 
