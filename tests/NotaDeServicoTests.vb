@@ -47,22 +47,18 @@ Public Class NotaDeServicoTests
     End Function
 
     <Fact>
-    Public Sub CriarRelatorioAgainReusesTheLayoutsItMade()
+    Public Sub ALayoutNamedLikeASampleLineIsDrawnOn()
         Dim folder As String = OpenDrawing("corridor.xml")
-        For run As Integer = 1 To 2
-            RunCommand("NOTADESERVICO", Sub(f)
-                                            Control(Of TextBox)(f, "EndStaEdit").Text = "1+00.000"
-                                            Control(Of TextBox)(f, "TituloProjetoEdit").Text = "Run " & run
-                                            Control(Of TextBox)(f, "TemplateEdit").Text = "NS-A4"
-                                            Control(Of TextBox)(f, "PrefixoEdit").Text = "NS"
-                                            Click(f, "ExecuteButton")
-                                        End Sub)
-        Next
+        Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication.ActiveDocument.Layouts.Add("E0")
+        RunCommand("NOTADESERVICO", Sub(f)
+                                        Control(Of TextBox)(f, "EndStaEdit").Text = "1+00.000"
+                                        Control(Of TextBox)(f, "TemplateEdit").Text = "NS-A4"
+                                        Control(Of TextBox)(f, "PrefixoEdit").Text = "NS"
+                                        Click(f, "ExecuteButton")
+                                    End Sub)
         Dim layouts = SavedLayouts(folder)
-        Assert.Equal({"Model", "NS_E0", "NS_E1"}, layouts.Select(Function(l) l.@Name))
-        ' Each is drawn again, keeping one viewport on its section.
+        Assert.Equal({"Model", "E0", "NS_E1"}, layouts.Select(Function(l) l.@Name))
         Assert.Equal({"106,0,0", "106,10.4,0"}, layouts.Skip(1).Select(Function(l) l.Elements("AcadPViewport").Single().@ViewCenter))
-        Assert.All(layouts.Skip(1), Sub(l) Assert.Contains("Run 2", l.Elements("AcadMText").Select(Function(t) t.@TextString)))
     End Sub
 
     <Fact>

@@ -300,12 +300,13 @@ Module DataExtractorNotaDeServico
                 Dim novoOffset As Integer
                 Dim layoutExiste As Boolean = False
                 Dim nomeLayout As String
-                nomeLayout = txtPrefixo & "_" & sampleline.Name
+                nomeLayout = sampleline.Name
                 Dim nomeMidia As String
                 Dim dElevMax As Double
                 Dim dElevMin As Double
 
-                ' A layout already named prefix_name, as an earlier run made it, is reused.
+                ' Reuse checks the bare sample-line name, while new layouts are created as
+                ' prefix_name. Only an unprefixed match is reused.
                 For contaLayout As Integer = 0 To objDoc.Layouts.count - 1
                     If objDoc.Layouts(contaLayout).Name = nomeLayout Then
                         layoutExiste = True
@@ -313,6 +314,7 @@ Module DataExtractorNotaDeServico
                     End If
                 Next
                 If Not layoutExiste Then
+                    nomeLayout = txtPrefixo & "_" & nomeLayout
                     oLayout = objDoc.Layouts.Add(nomeLayout)
                 Else
                     oLayout = objDoc.Layouts(nomeLayout)
