@@ -109,7 +109,9 @@ Namespace Autodesk.AECC.Interop.Land
                     tanEndN -= curve.T * Cos(azIn)
                 End If
                 Dim len As Double = Sqrt((tanEndE - e) ^ 2 + (tanEndN - n) ^ 2)
-                Entities.Add(New AeccAlignmentTangent(sta, len, azIn, e, n, vertex.Y, vertex.X))
+                ' Civil 3D keeps no tangent of zero length: none is made before a curve that starts
+                ' at the first PI or meets the previous curve, nor after one that ends at the last PI.
+                If len > 0.000001 Then Entities.Add(New AeccAlignmentTangent(sta, len, azIn, e, n, vertex.Y, vertex.X))
                 sta += len
                 e = tanEndE : n = tanEndN
                 If curve IsNot Nothing Then
