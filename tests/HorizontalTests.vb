@@ -51,3 +51,71 @@ Public Class HorizontalRangeTests
     End Sub
 
 End Class
+
+Public Class HorizontalShapeTests
+
+    <Fact>
+    Public Sub HorizontalLaysOutACurveOnlyAlignmentAndASingleTangent()
+        Dim folder As String = OpenDrawing("horizontal.xml")
+        RunCommand("HORIZONTAL", Sub(f) Click(f, "ExecuteButton"))
+        Assert.Empty(Messages)
+        Dim rows = ReadReport(IO.Path.Combine(folder, "RelAlinhamentoHorizontal.xls"))
+        ' Curva is one arc and no tangent, R 100 turning 90° right from 50+0 (1000 m): centre
+        ' (N 5000, E 5100), PC (N 5000, E 5000), PT (N 5100, E 5100) at 1000 + 50π = 57+17.080.
+        Dim curva As Integer = Array.FindIndex(rows, Function(r) r(0) = "Alinhamento: Curva")
+        Assert.Equal({"5000", "5000", "", "", "5100", "50+0.000", "", "", "57+17.080"}, rows(curva + 6).Skip(4))
+        Assert.Equal({"5100", "5000", "", "", "5100"}, rows(curva + 7).Skip(4))
+        Assert.Equal({"FIM", "Y", "5100"}, rows(curva + 8).Take(3))
+        ' Reta is a single tangent due north: INÍCIO at its begin point, FIM at its end 40+0 (400 m
+        ' in stations of 10 m).
+        Dim reta As Integer = Array.FindIndex(rows, Function(r) r(0) = "Alinhamento: Reta")
+        Assert.Equal({"INÍCIO", "Y", "5000"}, rows(reta + 4).Take(3))
+        Assert.Equal({"X", "6000", "0°00'00.00"""}, rows(reta + 5).Skip(1).Take(3))
+        Assert.Equal({"FIM", "Y", "5400"}, rows(reta + 6).Take(3))
+        Assert.Equal("40+0.000", rows(reta + 6)(12))
+    End Sub
+
+    <Fact>
+    Public Sub TangentsOutOfStationOrderAreSortedAsWholeRowsByNumber()
+        ' Tangent rows (start, end, direction, PI north, PI east) in the order an edited alignment
+        ' may list its entities; each PI is 1000 north and 2000 east of its tangent's start.
+        Dim starts As Double() = {0, 95.5, 310.2, 20.4, 1250.7}
+        Dim m(starts.Length, 10) As Object
+        For i As Integer = 0 To starts.Length - 1
+            m(i, 0) = starts(i) : m(i, 1) = starts(i) + 10 : m(i, 2) = "az" & i
+            m(i, 3) = starts(i) + 1000 : m(i, 4) = starts(i) + 2000
+        Next
+        Global.C3DDLL.C3DDLL.DataExtractorAlinhamentoHorizontal.matrizAzimute = m
+        Global.C3DDLL.C3DDLL.DataExtractorAlinhamentoHorizontal.linhaAZM = starts.Length
+        Global.C3DDLL.C3DDLL.DataExtractorAlinhamentoHorizontal.organizaAzimute()
+        Assert.Equal({0, 20.4, 95.5, 310.2, 1250.7}, Enumerable.Range(0, 5).Select(Function(i) DirectCast(m(i, 0), Double)))
+        Assert.Equal({"az0", "az3", "az1", "az2", "az4"}, Enumerable.Range(0, 5).Select(Function(i) m(i, 2)))
+        For i As Integer = 0 To 4
+            Assert.Equal({CDbl(m(i, 0)) + 1000, CDbl(m(i, 0)) + 2000}, {m(i, 3), m(i, 4)})
+        Next
+    End Sub
+
+End Class
+
+Public Class HorizontalCultureTests
+
+    <Fact>
+    Public Sub HorizontalKeepsTheEndStationsFractionUnderACommaCulture()
+        Dim folder As String = OpenDrawing("horizontal.xml")
+        ' Util splits Str's text at Ponto, which the commands take from the culture when first used:
+        ' keep the one the other runs have, so that only the report runs under pt-BR.
+        Dim ponto As String = Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+            RunCommand("HORIZONTAL", Sub(f) Click(f, "ExecuteButton"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Dim rows = ReadReport(IO.Path.Combine(folder, "RelAlinhamentoHorizontal.xls"))
+        ' Espiral ends at the ET of its spiral-curve-spiral, 533.833 m: its one row becomes FIM.
+        Dim espiral As Integer = Array.FindIndex(rows, Function(r) r(0) = "Alinhamento: Espiral")
+        Assert.Equal({"FIM", "8+19,673", "10+19,673", "24+13,833", "26+13,833"}, rows(espiral + 6).Take(1).Concat(rows(espiral + 6).Skip(9)))
+    End Sub
+
+End Class

@@ -68,8 +68,8 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' matrizFinalPE after the complementary extraction, whichever ran last.
     ''' </summary>
     Public linhaFinal As Integer
-    Public inicioAlinhamentoEstaca, inicioAlinhamentoNorte, inicioAlinhamentoEste As String
-    Public fimAlinhamentoEstaca, fimAlinhamentoNorte, fimAlinhamentoEste As String
+    Public inicioAlinhamentoEstaca, inicioAlinhamentoNorte, inicioAlinhamentoEste As Double
+    Public fimAlinhamentoEstaca, fimAlinhamentoNorte, fimAlinhamentoEste As Double
 
 
     ''' <summary>
@@ -551,7 +551,8 @@ Public Module DataExtractorAlinhamentoHorizontal
         ReDim matrizTodasEstruturas(pAlignStations.Count, 30)
         Dim tPonto, tAzimute As Boolean
         tPonto = False
-        tAzimute = False
+        ' An alignment made only of curves has no tangent to merge.
+        tAzimute = (linhaAZM = 0)
         Dim aValue, aValue2 As Double
         Dim indList, indLP, indTA As Integer
         indList = 0
@@ -770,7 +771,9 @@ Public Module DataExtractorAlinhamentoHorizontal
             If (matrizTodasEstruturas(indLP, 6) IsNot Nothing Or matrizTodasEstruturas(indLP, 9) IsNot Nothing) And
                 matrizPIsOK(indList, 3) = "PI" And
                 (val(matrizPIsOK(indList, 0)) >= val(matrizTodasEstruturas(indLP, 6)) And
-                matrizPIsOK(indList, 0) <= matrizTodasEstruturas(indLP, 9)) Then
+                matrizPIsOK(indList, 0) <= matrizTodasEstruturas(indLP, 9)) And
+                matrizTodasEstruturas(indLP, 15) Is Nothing And
+                matrizTodasEstruturas(indLP, 16) Is Nothing Then
 
                 matrizTodasEstruturas(indLP, 15) = matrizPIsOK(indList, 1)
                 matrizTodasEstruturas(indLP, 16) = matrizPIsOK(indList, 2)
@@ -778,7 +781,9 @@ Public Module DataExtractorAlinhamentoHorizontal
                 matrizTodasEstruturas(indLP, 9) Is Nothing And
                 matrizPIsOK(indList, 3) = "CPI" And
                 (val(matrizPIsOK(indList, 0)) >= val(matrizTodasEstruturas(indLP, 0)) And
-                val(matrizPIsOK(indList, 0)) <= val(matrizTodasEstruturas(indLP, 3))) Then
+                val(matrizPIsOK(indList, 0)) <= val(matrizTodasEstruturas(indLP, 3))) And
+                matrizTodasEstruturas(indLP, 15) Is Nothing And
+                matrizTodasEstruturas(indLP, 16) Is Nothing Then
 
                 matrizTodasEstruturas(indLP, 15) = matrizPIsOK(indList, 1)
                 matrizTodasEstruturas(indLP, 16) = matrizPIsOK(indList, 2)
@@ -815,9 +820,9 @@ Public Module DataExtractorAlinhamentoHorizontal
         Next
 
         ' Rows 0–1 hold INÍCIO and body pairs start at row 2. A FIM pair either follows the body
-        ' or replaces its last pair.
-        ReDim dadosfinais(pAlignStations.Count, 30)
-        ReDim dadosfinaisRowSpan(pAlignStations.Count, 30)
+        ' or replaces its last pair, so the table takes two rows per merged row and four more.
+        ReDim dadosfinais(2 * linhaFinal + 4, 30)
+        ReDim dadosfinaisRowSpan(2 * linhaFinal + 4, 30)
 
         Dim indice As Integer
         indice = 1
@@ -912,6 +917,10 @@ Public Module DataExtractorAlinhamentoHorizontal
             dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(0, 1))
             dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(0, 2))
             If matrizTodasEstruturas(0, 6) IsNot Nothing Then
+                ' A row with an EC was opened at a TE, which holds easting in column 1 and northing
+                ' in column 2, so the two are read in the reverse order, as the body does.
+                dadosfinais(linha, 5) = CDbl(matrizTodasEstruturas(0, 2))
+                dadosfinais(linha + 1, 5) = CDbl(matrizTodasEstruturas(0, 1))
                 dadosfinais(linha, 6) = CDbl(matrizTodasEstruturas(0, 7))
                 dadosfinais(linha + 1, 6) = CDbl(matrizTodasEstruturas(0, 8))
                 dadosfinais(linha, 7) = CDbl(matrizTodasEstruturas(0, 10))
@@ -1543,7 +1552,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' Bubble sort of the first linhaAZM rows by start station, ascending.
     ''' </summary>
     Function organizaAzimute()
-        Dim azimute1, azimute2, temp As String
+        Dim azimute1, azimute2, temp, piNorte, piEste As Object
         Dim intAZM, intAZM2 As Integer
 
         For intAZM = linhaAZM - 1 To 0 Step -1
@@ -1552,13 +1561,19 @@ Public Module DataExtractorAlinhamentoHorizontal
                     azimute1 = matrizAzimute(intAZM2, 0)
                     azimute2 = matrizAzimute(intAZM2, 1)
                     temp = matrizAzimute(intAZM2, 2)
+                    piNorte = matrizAzimute(intAZM2, 3)
+                    piEste = matrizAzimute(intAZM2, 4)
 
                     matrizAzimute(intAZM2, 0) = matrizAzimute(intAZM2 + 1, 0)
                     matrizAzimute(intAZM2, 1) = matrizAzimute(intAZM2 + 1, 1)
                     matrizAzimute(intAZM2, 2) = matrizAzimute(intAZM2 + 1, 2)
+                    matrizAzimute(intAZM2, 3) = matrizAzimute(intAZM2 + 1, 3)
+                    matrizAzimute(intAZM2, 4) = matrizAzimute(intAZM2 + 1, 4)
                     matrizAzimute(intAZM2 + 1, 0) = azimute1
                     matrizAzimute(intAZM2 + 1, 1) = azimute2
                     matrizAzimute(intAZM2 + 1, 2) = temp
+                    matrizAzimute(intAZM2 + 1, 3) = piNorte
+                    matrizAzimute(intAZM2 + 1, 4) = piEste
                 End If
             Next
         Next
@@ -1568,7 +1583,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' Bubble sort of the first linhaCurva rows by start station, ascending.
     ''' </summary>
     Function organizaCurva()
-        Dim azimute1, azimute2, cn, ce, temp As String
+        Dim azimute1, azimute2, cn, ce, temp As Object
         Dim intAZM, intAZM2 As Integer
 
         For intAZM = linhaCurva - 1 To 0 Step -1
@@ -1596,7 +1611,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' Bubble sort of the first linhaSCS rows by start station, ascending.
     ''' </summary>
     Sub organizaEspiralCurvaEspiral()
-        Dim azimute1, azimute2, cn, ce, temp As String
+        Dim azimute1, azimute2, cn, ce, temp As Object
         Dim intAZM, intAZM2 As Integer
 
         For intAZM = linhaSCS - 1 To 0 Step -1
@@ -1625,7 +1640,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' Bubble sort of the first linhaPIs rows by station, ascending.
     ''' </summary>
     Function organizaPIs()
-        Dim azimute1, azimute2, cn, ce, temp As String
+        Dim azimute1, azimute2, cn, ce, temp As Object
         Dim intAZM0, intAZM1 As Integer
 
         For intAZM0 = linhaPIs - 1 To 0 Step -1
@@ -1657,7 +1672,7 @@ Public Module DataExtractorAlinhamentoHorizontal
     ''' when several fall within its range.
     ''' </summary>
     Function organizaPIsOK(ByVal oAlignment As Autodesk.AECC.Interop.Land.AeccAlignment)
-        Dim azimute1, azimute2, cn, ce, temp As String
+        Dim azimute1, azimute2, cn, ce, temp As Object
         Dim intAZM0, intAZM1 As Integer
 
         For intAZM0 = linhaPIsOK - 1 To 0 Step -1
