@@ -33,13 +33,13 @@ Public Module DataExtractorHorizontalPorEstaca
     Public matrizDadosFinais(,) As Object
     Public linhaDadosFinais As Integer
 
-    Public inicioAlinhamentoEstaca As String
+    Public inicioAlinhamentoEstaca As Double
     Public inicioAlinhamentoNorte As String
     Public inicioAlinhamentoEste As String
     Public inicioAlinhamentoInsere As String
 
 
-    Public fimAlinhamentoEstaca As String
+    Public fimAlinhamentoEstaca As Double
     Public fimAlinhamentoNorte As String
     Public fimAlinhamentoEste As String
     Public fimAlinhamentoInsere As String
@@ -206,11 +206,12 @@ Public Module DataExtractorHorizontalPorEstaca
         Dim g_staEnd As Double
 
 
-        ' This rounds (start + 20) down to a multiple of the increment. For example, start 1003.5
-        ' with increment 20 gives Int(1023.5 / 20) = 51, so the first station is 1020. An exact
-        ' start of 1000 also gives 1020, so the alignment start itself is never a loop station
-        ' here; it is added separately as the start row.
-        g_staStart = oAlignment.StationIndexIncrement * Int((oAlignment.StartingStation + 20) / oAlignment.StationIndexIncrement)
+        ' This rounds (start + increment) down to a multiple of the increment. For example, start
+        ' 1003.5 with increment 20 gives Int(1023.5 / 20) = 51, so the first station is 1020, and
+        ' with increment 10 gives Int(1013.5 / 10) = 101, so 1010. An exact start of 1000 gives
+        ' 1020 or 1010, so the alignment start itself is never a loop station here; it is added
+        ' separately as the start row.
+        g_staStart = oAlignment.StationIndexIncrement * Int((oAlignment.StartingStation + oAlignment.StationIndexIncrement) / oAlignment.StationIndexIncrement)
 
         g_staEnd = oAlignment.EndingStation             ' Final station
 
@@ -345,12 +346,14 @@ Public Module DataExtractorHorizontalPorEstaca
         inicioAlinhamentoInsere = ""
 
 
-        ' Geometry points are taken from the whole alignment, not only between stationStart and
-        ' stationEnd. They are appended after the interval stations, so the rows stay unsorted
-        ' until organizaTodosPontos runs.
+        ' Geometry points are taken only between stationStart and stationEnd, as the interval
+        ' stations are, so the counters below tell a stretch that opens or closes inside a curve.
+        ' They are appended after the interval stations, so the rows stay unsorted until
+        ' organizaTodosPontos runs.
         For Each oAlignmentStation In oAlignStations
 
             Dim oAliStation2 As AeccAlignmentStation = oAlignmentStation
+            If oAliStation2.Station < stationStart Or oAliStation2.Station > stationEnd Then Continue For
 
 
             If oAliStation2.GeometryPointType = AeccGeometryPointType.aeccCurveCompCurve Then
@@ -501,7 +504,7 @@ Public Module DataExtractorHorizontalPorEstaca
 
 
         Dim c, i As Integer
-        Dim auxStation As String
+        Dim auxStation As Object
         Dim auxNorth As String
         Dim auxEast As String
         Dim auxInsere As String
@@ -656,8 +659,9 @@ Public Module DataExtractorHorizontalPorEstaca
         End If
 
         ' The end row is appended after the last written row, labelled with the closing point
-        ' found above.
-        If fimAlinhamentoEstaca > matrizTodosPontos(a, 0) Then
+        ' found above, unless the last sorted point (row e - 1) is the end itself, compared at 3
+        ' decimals as the start row is.
+        If e = 0 OrElse CDbl(Format(Convert.ToDouble(fimAlinhamentoEstaca), "0.000")) > CDbl(Format(CDbl(matrizTodosPontos(e - 1, 0)), "0.000")) Then
             matrizDadosFinais(a, 0) = Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) + " " + tipoCurva2
             matrizDadosFinais(a, 1) = Convert.ToDouble(fimAlinhamentoNorte)
             matrizDadosFinais(a, 2) = Convert.ToDouble(fimAlinhamentoEste)
