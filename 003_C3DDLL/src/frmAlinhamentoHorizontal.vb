@@ -210,10 +210,10 @@ Public Class frmAlinhamentoHorizontal
         ' Only allows the input can be a number or '.',because for station data
         Try
             If e.KeyChar <> ControlChars.Back Then
-                ' This only beeps; the key still reaches the box, and a bad value is caught when
-                ' focus leaves it.
+                ' Any other key beeps and is dropped, so it never reaches the box.
                 If (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                     Beep()
+                    e.Handled = True
                 End If
             End If
 
@@ -228,10 +228,10 @@ Public Class frmAlinhamentoHorizontal
         Try
             Dim oListItem As ListViewItem
 
-            oListItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then oListItem = ListView.SelectedItems(0)
             If (g_oAlignment Is Nothing Or oListItem Is Nothing) Then
 
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 
@@ -265,7 +265,7 @@ Public Class frmAlinhamentoHorizontal
     Private Sub EndStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.TextChanged
         Dim oListItem As ListViewItem
 
-        oListItem = ListView.SelectedItems(0)
+        If ListView.SelectedItems.Count > 0 Then oListItem = ListView.SelectedItems(0)
         If Not (oListItem Is Nothing) Then
             ' Column 4 of the selected row is what the report reads as the end station.
             oListItem.SubItems.Item(4).Text = EndStaEdit.Text
@@ -277,10 +277,10 @@ Public Class frmAlinhamentoHorizontal
         ' Only allows the input can be a number or '.',because for station data
 
         If e.KeyChar <> ControlChars.Back Then
-            ' This only beeps; the key still reaches the box, and a bad value is caught when focus
-            ' leaves it.
+            ' Any other key beeps and is dropped, so it never reaches the box.
             If (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
+                e.Handled = True
             End If
         End If
 
@@ -291,7 +291,7 @@ Public Class frmAlinhamentoHorizontal
         Try
             Dim oListItem As ListViewItem
 
-            oListItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then oListItem = ListView.SelectedItems(0)
             If (g_oAlignment Is Nothing Or oListItem Is Nothing) Then
 
                 StartStaEdit.Text = ""
@@ -330,7 +330,7 @@ Public Class frmAlinhamentoHorizontal
             Dim oListItem As ListViewItem
 
 
-            oListItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then oListItem = ListView.SelectedItems(0)
             If Not (oListItem Is Nothing) Then
                 ' Column 3 of the selected row is what the report reads as the start station.
                 oListItem.SubItems.Item(3).Text = StartStaEdit.Text
