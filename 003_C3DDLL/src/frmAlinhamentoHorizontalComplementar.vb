@@ -220,6 +220,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             ' test for numeric or allowable edit key
             If (e.KeyChar = Chr(Keys.Back) = False) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
                 Beep()
+                e.Handled = True
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -230,10 +231,10 @@ Public Class frmAlinhamentoHorizontalComplementar
     Private Sub EndStaEdit_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.LostFocus
         Try
             Dim lv As ListViewItem
-            lv = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then lv = ListView.SelectedItems(0)
             If g_oAlignment Is Nothing Or lv Is Nothing Then
 
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 
@@ -263,7 +264,7 @@ Public Class frmAlinhamentoHorizontalComplementar
 
     Private Sub EndStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.TextChanged
         Dim lv As ListViewItem
-        lv = ListView.SelectedItems(0)
+        If ListView.SelectedItems.Count > 0 Then lv = ListView.SelectedItems(0)
         If lv IsNot Nothing Then
             ' The report loop reads the end station from this sub-item, not from the text box.
             lv.SubItems(4).Text = EndStaEdit.Text
@@ -276,13 +277,14 @@ Public Class frmAlinhamentoHorizontalComplementar
         ' test for numeric or allowable edit key
         If (e.KeyChar = Chr(Keys.Back) = False) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
             Beep()
+            e.Handled = True
         End If
     End Sub
 
     Private Sub StartStaEdit_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartStaEdit.LostFocus
         Try
             Dim lv As ListViewItem
-            lv = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then lv = ListView.SelectedItems(0)
             If g_oAlignment Is Nothing Or lv Is Nothing Then
                 StartStaEdit.Text = ""
                 Exit Sub
@@ -316,7 +318,7 @@ Public Class frmAlinhamentoHorizontalComplementar
     Private Sub StartStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartStaEdit.TextChanged
         Try
             Dim lv As ListViewItem
-            lv = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then lv = ListView.SelectedItems(0)
             If lv IsNot Nothing Then
                 ' The report loop reads the start station from this sub-item.
                 lv.SubItems(3).Text = StartStaEdit.Text
