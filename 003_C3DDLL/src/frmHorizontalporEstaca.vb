@@ -240,11 +240,11 @@ Public Class frmHorizontalporEstaca
 
     Private Sub EndStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
-            ' Only beeps on characters other than digits, '.', '+', '-' and backspace. e.Handled
-            ' is left unset, so the key is still typed, and the parse on focus loss is what
-            ' rejects bad text.
+            ' Beeps on characters other than digits, '.', '+', '-' and backspace, and sets
+            ' e.Handled so the key is not typed.
             If Not (e.KeyChar = ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And Not (e.KeyChar = "."c) And Not (e.KeyChar = "+") And Not (e.KeyChar = "-") Then
                 Beep()
+                e.Handled = True
             End If
         Catch ExceptionErr As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ExceptionErr.Message)
@@ -254,10 +254,10 @@ Public Class frmHorizontalporEstaca
     Private Sub EndStaEdit_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.LostFocus
         Try
             Dim CurItem As ListViewItem
-            CurItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then CurItem = ListView.SelectedItems(0)
 
             If g_oAlignment Is Nothing Or CurItem Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 
@@ -291,7 +291,7 @@ Public Class frmHorizontalporEstaca
     Private Sub EndStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.TextChanged
         Try
             Dim CurItem As ListViewItem
-            CurItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then CurItem = ListView.SelectedItems(0)
 
             If Not CurItem Is Nothing Then
                 ' Copies the edit box into the selected row, since the row is what the report
@@ -307,6 +307,7 @@ Public Class frmHorizontalporEstaca
         Try
             If Not (e.KeyChar = ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And Not (e.KeyChar = "."c) And Not (e.KeyChar = "+") And Not (e.KeyChar = "-") Then
                 Beep()
+                e.Handled = True
             End If
 
         Catch ExceptionErr As Autodesk.AutoCAD.Runtime.Exception
@@ -317,7 +318,7 @@ Public Class frmHorizontalporEstaca
     Private Sub StartStaEdit_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartStaEdit.LostFocus
         Try
             Dim CurItem As ListViewItem
-            CurItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then CurItem = ListView.SelectedItems(0)
             If g_oAlignment Is Nothing Or CurItem Is Nothing Then
                 StartStaEdit.Text = ""
                 Exit Sub
@@ -352,7 +353,7 @@ Public Class frmHorizontalporEstaca
     Private Sub StartStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartStaEdit.TextChanged
         Try
             Dim CurItem As ListViewItem
-            CurItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then CurItem = ListView.SelectedItems(0)
 
             If Not CurItem Is Nothing Then
                 ' Copies the edit box into the selected row, since the row is what the report
