@@ -212,14 +212,15 @@ Public Class frmAlinhamentoVertical
 
     Private Sub EndStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
-            ' This only beeps. e.Handled is left unset, so the key is still typed, and the real
-            ' check happens on LostFocus.
+            ' A key other than a digit, '.', '+', '-' or backspace beeps and is dropped through
+            ' e.Handled, so it is not typed; the range check happens on LostFocus.
             If Not ((e.KeyChar = Chr(Keys.Back)) Or _
                e.KeyChar >= "0" And e.KeyChar <= "9" Or _
                e.KeyChar = "." Or _
                e.KeyChar = "+" Or _
                e.KeyChar = "-") Then
                 Call Beep()
+                e.Handled = True
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -232,10 +233,10 @@ Public Class frmAlinhamentoVertical
         Dim DblVal As Double
 
         Try
-            oItem = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems.Item(0)
 
             If (g_oProfile Is Nothing Or oItem Is Nothing) Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 
@@ -272,7 +273,7 @@ Public Class frmAlinhamentoVertical
 
         ' Set the selected item to the one just checked by the user
         Try
-            oItem = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems.Item(0)
             If Not (oItem Is Nothing) Then
                 ' Writes the edited text into the selected row, which is where Execute reads the
                 ' stations from.
@@ -293,6 +294,7 @@ Public Class frmAlinhamentoVertical
                e.KeyChar = "-") Then
 
                 Call Beep()
+                e.Handled = True
 
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
@@ -309,7 +311,7 @@ Public Class frmAlinhamentoVertical
 
         Try
             ' Both the oProfile and the selected item must exist to continue.
-            oItem = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems.Item(0)
             If (g_oProfile Is Nothing Or oItem Is Nothing) Then
                 StartStaEdit.Text = ""
                 Exit Sub
@@ -347,7 +349,7 @@ Public Class frmAlinhamentoVertical
 
         Try
             ' Set the selected item to the one just checked by the user
-            oItem = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then oItem = ListView.SelectedItems.Item(0)
             If Not (oItem Is Nothing) Then
                 oItem.SubItems(nStationStartIndex).Text = StartStaEdit.Text
             End If
