@@ -257,7 +257,7 @@ Public Class frmVerticalporEstaca
         End Try
     End Sub
     ''' <summary>
-    ''' Any key other than digits, ".", "+", "-" and Backspace makes a beep. e.Handled is never set.
+    ''' Any key other than digits, ".", "+", "-" and Backspace makes a beep and is dropped.
     ''' </summary>
     Private Sub EndStaEdit_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
@@ -269,6 +269,7 @@ Public Class frmVerticalporEstaca
                         If e.KeyChar <> "+" Then
                             If e.KeyChar <> "-" Then
                                 Beep()
+                                e.Handled = True
                             End If
                         End If
                     End If
@@ -284,10 +285,10 @@ Public Class frmVerticalporEstaca
         Try
             Dim lvwItemSel As System.Windows.Forms.ListViewItem
 
-            lvwItemSel = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then lvwItemSel = ListView.SelectedItems.Item(0)
 
             If g_oProfile Is Nothing Or lvwItemSel Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 
@@ -321,7 +322,7 @@ Public Class frmVerticalporEstaca
     Private Sub EndStaEdit_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EndStaEdit.TextChanged
         Try
             Dim selectedPoint As System.Windows.Forms.ListViewItem
-            selectedPoint = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then selectedPoint = ListView.SelectedItems.Item(0)
             If selectedPoint Is Nothing Then
                 Exit Sub
             End If
@@ -346,6 +347,7 @@ Public Class frmVerticalporEstaca
                         If e.KeyChar <> "+" Then
                             If e.KeyChar <> "-" Then
                                 Beep()
+                                e.Handled = True
                             End If
                         End If
                     End If
@@ -363,7 +365,7 @@ Public Class frmVerticalporEstaca
             Try
                 Dim lvwItemSel As System.Windows.Forms.ListViewItem
 
-                lvwItemSel = ListView.SelectedItems.Item(0)
+                If ListView.SelectedItems.Count > 0 Then lvwItemSel = ListView.SelectedItems.Item(0)
 
                 If g_oProfile Is Nothing Or lvwItemSel Is Nothing Then
                     StartStaEdit.Text = ""
@@ -403,7 +405,7 @@ Public Class frmVerticalporEstaca
     Private Sub StartStaEdit_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartStaEdit.TextChanged
         Try
             Dim selectedPoint As System.Windows.Forms.ListViewItem
-            selectedPoint = ListView.SelectedItems.Item(0)
+            If ListView.SelectedItems.Count > 0 Then selectedPoint = ListView.SelectedItems.Item(0)
             If selectedPoint Is Nothing Then
                 Exit Sub
             End If
