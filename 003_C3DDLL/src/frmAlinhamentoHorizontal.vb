@@ -210,10 +210,11 @@ Public Class frmAlinhamentoHorizontal
         ' Only allows the input can be a number or '.',because for station data
         Try
             If e.KeyChar <> ControlChars.Back Then
-                ' Any other key beeps and is dropped, so it never reaches the box.
+                ' Any other key beeps, and a typed character is dropped, so it never reaches the
+                ' box.
                 If (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                     Beep()
-                    e.Handled = True
+                    e.Handled = Not Char.IsControl(e.KeyChar)
                 End If
             End If
 
@@ -277,10 +278,11 @@ Public Class frmAlinhamentoHorizontal
         ' Only allows the input can be a number or '.',because for station data
 
         If e.KeyChar <> ControlChars.Back Then
-            ' Any other key beeps and is dropped, so it never reaches the box.
+            ' Any other key beeps, and a typed character is dropped, so it never reaches the
+            ' box.
             If (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
-                e.Handled = True
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
         End If
 

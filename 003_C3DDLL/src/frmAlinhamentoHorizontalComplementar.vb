@@ -220,7 +220,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             ' test for numeric or allowable edit key
             If (e.KeyChar = Chr(Keys.Back) = False) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
                 Beep()
-                e.Handled = True
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -277,7 +277,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         ' test for numeric or allowable edit key
         If (e.KeyChar = Chr(Keys.Back) = False) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
             Beep()
-            e.Handled = True
+            e.Handled = Not Char.IsControl(e.KeyChar)
         End If
     End Sub
 

@@ -212,15 +212,15 @@ Public Class frmAlinhamentoVertical
 
     Private Sub EndStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
-            ' A key other than a digit, '.', '+', '-' or backspace beeps and is dropped through
-            ' e.Handled, so it is not typed; the range check happens on LostFocus.
+            ' A key other than a digit, '.', '+', '-' or backspace beeps, and a typed character is
+            ' dropped through e.Handled; the range check happens on LostFocus.
             If Not ((e.KeyChar = Chr(Keys.Back)) Or _
                e.KeyChar >= "0" And e.KeyChar <= "9" Or _
                e.KeyChar = "." Or _
                e.KeyChar = "+" Or _
                e.KeyChar = "-") Then
                 Call Beep()
-                e.Handled = True
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -294,7 +294,7 @@ Public Class frmAlinhamentoVertical
                e.KeyChar = "-") Then
 
                 Call Beep()
-                e.Handled = True
+                e.Handled = Not Char.IsControl(e.KeyChar)
 
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception

@@ -241,10 +241,10 @@ Public Class frmHorizontalporEstaca
     Private Sub EndStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
             ' Beeps on characters other than digits, '.', '+', '-' and backspace, and sets
-            ' e.Handled so the key is not typed.
+            ' e.Handled so a typed character is dropped.
             If Not (e.KeyChar = ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And Not (e.KeyChar = "."c) And Not (e.KeyChar = "+") And Not (e.KeyChar = "-") Then
                 Beep()
-                e.Handled = True
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
         Catch ExceptionErr As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ExceptionErr.Message)
@@ -307,7 +307,7 @@ Public Class frmHorizontalporEstaca
         Try
             If Not (e.KeyChar = ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And Not (e.KeyChar = "."c) And Not (e.KeyChar = "+") And Not (e.KeyChar = "-") Then
                 Beep()
-                e.Handled = True
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
 
         Catch ExceptionErr As Autodesk.AutoCAD.Runtime.Exception

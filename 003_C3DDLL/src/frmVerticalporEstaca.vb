@@ -257,7 +257,7 @@ Public Class frmVerticalporEstaca
         End Try
     End Sub
     ''' <summary>
-    ''' Any key other than digits, ".", "+", "-" and Backspace makes a beep and is dropped.
+    ''' Any key other than digits, ".", "+", "-" and Backspace makes a beep; a typed character is dropped.
     ''' </summary>
     Private Sub EndStaEdit_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
@@ -269,7 +269,7 @@ Public Class frmVerticalporEstaca
                         If e.KeyChar <> "+" Then
                             If e.KeyChar <> "-" Then
                                 Beep()
-                                e.Handled = True
+                                e.Handled = Not Char.IsControl(e.KeyChar)
                             End If
                         End If
                     End If
@@ -347,7 +347,7 @@ Public Class frmVerticalporEstaca
                         If e.KeyChar <> "+" Then
                             If e.KeyChar <> "-" Then
                                 Beep()
-                                e.Handled = True
+                                e.Handled = Not Char.IsControl(e.KeyChar)
                             End If
                         End If
                     End If
