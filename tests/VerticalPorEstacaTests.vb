@@ -5,9 +5,12 @@ Public Class VerticalPorEstacaTests
     <Fact>
     Public Sub VerticalPorEstacaWritesEveryStationAndGeometryPointInOrder()
         Dim folder As String = OpenDrawing("drawing.xml")
-        RunCommand("VERTICALPORESTACA", Sub(f) Click(f, "ExecuteButton"))
+        RunCommand("VERTICALPORESTACA", Sub(f)
+                                            Control(Of Windows.Forms.ListView)(f, "ListView").Items(1).Checked = False
+                                            Click(f, "ExecuteButton")
+                                        End Sub)
         Dim rows = ReadReport(IO.Path.Combine(folder, "RelVerticalporEstaca.xls"))
-        Dim data = rows.Skip(Array.FindIndex(rows, Function(r) r(0) = "Estaca") + 1).ToArray()
+        Dim data = rows.Skip(Array.FindIndex(rows, Function(r) r(0) = "Estaca") + 1).TakeWhile(Function(r) r(0) <> "").ToArray()
         Dim cota = Function(estaca As String) Val(data.First(Function(r) r(0) = estaca)(1))
         ' On the first grade (2 %): 100 + 0.02 * 100.
         Assert.Equal(102, cota("5+0.000 "))

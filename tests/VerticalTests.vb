@@ -13,7 +13,7 @@ Public Class VerticalTests
                                    Click(f, "ExecuteButton")
                                End Sub)
         ' The existing-ground profile is not listed; 0 to 1200 at 20 per station index.
-        Assert.Equal({"Greide|Projeto|0+00.00|60+00.00|Eixo Principal"}, listed)
+        Assert.Equal({"Greide|Projeto|0+00.00|60+00.00|Eixo Principal", "Trecho|Variante|7+10.50|56+10.50|Eixo Principal"}, listed)
         Dim rows = ReadReport(IO.Path.Combine(folder, "RelAlinhamentoVertical.xls"))
         Dim ini As Integer = Array.FindIndex(rows, Function(r) r.Length > 1 AndAlso r(1) = "Inicial")
         ' Grades: 6/300 = 2 %, -7.7/350 = -2.2 %, 2.7/250 = 1.08 %, 3/300 = 1 %.
