@@ -219,8 +219,8 @@ Public Module DataExtractorAlinhamentoVertical
         linhaDadosFinais = linhaDadosFinais + 1
 
         ' Only interior rows are handled here; the first and last are written outside the loop. On
-        ' exit, index equals linhaDados - 1, the last filled row, which the code below reads. With
-        ' fewer than three rows the loop body is skipped and index stays 1.
+        ' exit, index equals linhaDados - 1, the last filled row. With fewer than three rows the
+        ' loop body is skipped and index stays 1, so the Final row reads row linhaDados - 1 itself.
         For index = 1 To linhaDados - 2
             If matrizDados(index, 2) <> Nothing Then
 
@@ -236,19 +236,19 @@ Public Module DataExtractorAlinhamentoVertical
                 cSf = ((matrizDados(index, 1) - matrizDados(index, 3)) / (fator1 / 100))
                 cSr = ((matrizDados(index, 5) - matrizDados(index, 1)) / (fator2 / 100))
 
-                auxtexto = Mid(cSf, 1, Len(cSf))
+                auxtexto = Mid(Str(cSf), 1, Len(cSf))
                 cSf = Val(auxtexto)
-                auxtexto = Mid(cSr, 1, Len(cSr))
+                auxtexto = Mid(Str(cSr), 1, Len(cSr))
                 cSr = Val(auxtexto)
 
                 ' Se eu divido por 100 eu faco por 8...
                 cM = ((matrizDados(index, 9) * ((cSr - cSf))) / (8 * 100))
 
 
-                ' When cSr equals cSf, these Double divisions yield Infinity or NaN rather than
-                ' raising an error. hf and hr are Single, so they keep less precision.
+                ' With equal halves the general formulas below reduce to (cSr - cSf) / (2 * L).
+                ' hf and hr are Single, so they keep less precision.
                 If fator1 = fator2 Then
-                    hf = (fator1 + fator2) / (cSr - cSf)
+                    hf = (cSr - cSf) / (2 * (fator1 + fator2))
                     hr = hf
                 Else
 
@@ -355,13 +355,13 @@ Public Module DataExtractorAlinhamentoVertical
                 cSr = matrizDados(index, nKIndex) * 100
             End If
         Else
-            cSr = matrizDados(index, nKIndex) * 100
+            cSr = matrizDados(linhaDados - 1, nKIndex) * 100
         End If
 
         matrizDadosFinais(linhaDadosFinais, 0) = ""
         matrizDadosFinais(linhaDadosFinais, 1) = " Final "
-        matrizDadosFinais(linhaDadosFinais, 2) = Util.formataEstacaExibeAlinhVertical(oProfile, Val(matrizDados(index, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
-        matrizDadosFinais(linhaDadosFinais, 3) = CDbl(matrizDados(index, 1))
+        matrizDadosFinais(linhaDadosFinais, 2) = Util.formataEstacaExibeAlinhVertical(oProfile, Val(matrizDados(linhaDados - 1, 0))).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara)
+        matrizDadosFinais(linhaDadosFinais, 3) = CDbl(matrizDados(linhaDados - 1, 1))
 
         ' After a curve, the closing grade sits on the PTV row and spans into the Final row.
         If matrizDados(index - 1, 2) <> Nothing Then
