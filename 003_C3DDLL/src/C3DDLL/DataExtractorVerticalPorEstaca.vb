@@ -105,7 +105,7 @@ Public Module DataExtractorVerticalPorEstaca
 
     ''' <summary>
     ''' ExtractData samples the profile, adds the key geometry points, sorts them and builds
-    ''' matrizDadosFinais. stationStart and stationEnd only filter the alignment-start row; every
+    ''' matrizDadosFinais. stationStart and stationEnd only filter the profile-start row; every
     ''' other row covers the whole profile.
     ''' </summary>
     Public Function ExtractData(oProfile As Land.AeccProfile, stationStart As Double, stationEnd As Double) As Boolean
@@ -120,10 +120,6 @@ Public Module DataExtractorVerticalPorEstaca
         Dim stationIndex As Integer
 
         Dim bpassou As Boolean
-
-        ' With Resume Next, a failing COM call skips to the next statement. The function still
-        ' returns True, and any value that was not set keeps its earlier content.
-        On Error Resume Next
 
         Dim ll As Integer
         ll = 0
@@ -164,6 +160,7 @@ Public Module DataExtractorVerticalPorEstaca
             i2 = i2 + 1
         Loop
         linhaTodosPontos = 0
+        inicioAlinhamentoInsere = ""
 
 
         Dim x1 As Double, y1 As Double, z1 As Double
@@ -176,7 +173,7 @@ Public Module DataExtractorVerticalPorEstaca
         ' The start values are set only when the alignment can locate the point. Otherwise the
         ' module fields keep the values from the previous run.
         If oProfile.Alignment.PointLocationEx(ett2, 0, 0, x1, y1, z1) = AeccAlignmentReturnValue.aeccOK Then
-            inicioAlinhamentoEstaca = oProfile.Alignment.StartingStation
+            inicioAlinhamentoEstaca = oProfile.StartingStation
             inicioAlinhamentoElevacao = oProfile.ElevationAt(ett2)
         End If
         ett2 = Format(oProfile.EndingStation, "#0.00")
@@ -186,21 +183,18 @@ Public Module DataExtractorVerticalPorEstaca
         If oProfile.Alignment.PointLocationEx(oProfile.EndingStation, 0, 0, x1, y1, z1) = AeccAlignmentReturnValue.aeccOK Then
             'End station
             'Vertical Alignment
-            fimAlinhamentoEstaca = oProfile.Alignment.EndingStation
+            fimAlinhamentoEstaca = oProfile.EndingStation
             fimAlinhamentoElevacao = oProfile.ElevationAt(oProfile.EndingStation)
         End If
 
         'for next (station incr.)
         lCt2 = lCt - 1  'REVERSE LOOKUP STATION
 
-        On Error Resume Next
-
-        ' Sampling starts one increment past the rounded start index. For example, a ratio of 6.85
-        ' with increment 20 rounds to 7, so the first sample is 8 × 20 = 160. Round uses banker's
-        ' rounding, so a ratio of 6.5 gives 6 and the first sample is 140.
+        ' Sampling starts at the first indexed station past the start. For example, a ratio of
+        ' 6.85 with increment 20 gives index 6, so the first sample is 7 × 20 = 140.
         Dim dAux As Double = Double.Parse(Util.pegaInteiro(oProfile.StartingStation) / oProfile.Alignment.StationIndexIncrement)
 
-        stationIndex = Round(dAux)
+        stationIndex = Int(dAux)
 
         dAux = Double.Parse((stationIndex + 1) * oProfile.Alignment.StationIndexIncrement)
 
@@ -348,7 +342,7 @@ Public Module DataExtractorVerticalPorEstaca
 
                         If controlePT > controlePC Then
                             If controlePT = 1 Then
-                                If Format(Convert.ToDouble(inicioAlinhamentoEstaca), "0.000") < Format(Convert.ToDouble(matrizTodosPontos(0, 0)), "0.000") Then
+                                If Round(Convert.ToDouble(inicioAlinhamentoEstaca), 3) < Round(Convert.ToDouble(matrizTodosPontos(0, 0)), 3) Then
                                     inicioAlinhamentoInsere = "PC"
                                 Else
                                     matrizTodosPontos(0, 2) = "PC"
@@ -432,12 +426,12 @@ Public Module DataExtractorVerticalPorEstaca
     ''' This is a bubble sort by station, ascending. Columns 0, 1, 2, 7, 8 and 9 move together, and
     ''' columns 3 to 6 and 10 stay in place. The strict &gt; keeps equal stations in their current
     ''' order, so a sampled station stays ahead of a key point at the same station. Swapped cells
-    ''' come back as strings through the String temporaries.
+    ''' other than the station come back as strings through the String temporaries.
     ''' </summary>
     Public Sub organizaTodosPontos(oProfile As Land.AeccProfile, stationStart As Double, stationEnd As Double)
 
 
-        Dim ponto1 As String
+        Dim ponto1 As Object
         Dim ponto2 As String
         Dim ponto3 As String
         Dim ponto4 As String
@@ -531,7 +525,7 @@ Public Module DataExtractorVerticalPorEstaca
 
             If inicioAlinhamentoEstaca >= stationStart And inicioAlinhamentoEstaca <= stationEnd Then
 
-                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Val(inicioAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & flagPT
+                matrizDadosFinais(0, 0) = Util.formataEstacaExibeVerticalPorEstaca(oProfile.Alignment, Convert.ToDouble(inicioAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & flagPT
 
                 matrizDadosFinais(0, 1) = Convert.ToDouble(inicioAlinhamentoElevacao)
 
@@ -614,8 +608,8 @@ Public Module DataExtractorVerticalPorEstaca
         End If
 
         'verifica se é estaca final
-        If fimAlinhamentoEstaca > matrizTodosPontos(aux, 0) Then
-            matrizDadosFinais(aux, 0) = oProfile.Alignment.GetStationStringWithEquations(Val(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & flagPT
+        If fimAlinhamentoEstaca > matrizTodosPontos(aux2 - 1, 0) Then
+            matrizDadosFinais(aux, 0) = oProfile.Alignment.GetStationStringWithEquations(Convert.ToDouble(fimAlinhamentoEstaca)).Replace(rplDe, rplPara) & " " & flagPT
 
             'pode não ser o ET ou PT a se gravar em estações intermeriárias
             ' e pode não ser o PC ou TE
