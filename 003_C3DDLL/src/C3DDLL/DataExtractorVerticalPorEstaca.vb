@@ -121,6 +121,10 @@ Public Module DataExtractorVerticalPorEstaca
 
         Dim bpassou As Boolean
 
+        ' With Resume Next, a failing COM call skips to the next statement. The function still
+        ' returns True, and any value that was not set keeps its earlier content.
+        On Error Resume Next
+
         Dim ll As Integer
         ll = 0
 
@@ -189,6 +193,8 @@ Public Module DataExtractorVerticalPorEstaca
 
         'for next (station incr.)
         lCt2 = lCt - 1  'REVERSE LOOKUP STATION
+
+        On Error Resume Next
 
         ' Sampling starts at the first indexed station past the start. For example, a ratio of
         ' 6.85 with increment 20 gives index 6, so the first sample is 7 × 20 = 140.
