@@ -75,6 +75,39 @@ Public Module Harness
         GetType(Control).GetMethod("OnLostFocus", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>Selects a row of the command's list, clears the selection (as clicking an empty area
+    ''' of the list does; both boxes stay enabled), then types into the end box and leaves it, and
+    ''' then the start box: nothing may throw, the row keeps its stations, and with no row to check
+    ''' against the box left is the one emptied.</summary>
+    Public Sub AssertStationBoxesIgnoreAClearedSelection(ByVal command As String, ByVal rowIndex As Integer,
+                                                          ByVal endText As String, ByVal startText As String)
+        OpenDrawing("drawing.xml")
+        Dim failure As Exception = Nothing
+        Dim row As String() = Nothing, rowAfter As String() = Nothing
+        Dim afterEnd As String() = Nothing, afterStart As String() = Nothing
+        RunCommand(command, Sub(f)
+                                Dim item = Control(Of ListView)(f, "ListView").Items(rowIndex)
+                                Dim ini = Control(Of TextBox)(f, "StartStaEdit"), fim = Control(Of TextBox)(f, "EndStaEdit")
+                                item.Selected = True
+                                row = {item.SubItems(3).Text, item.SubItems(4).Text}
+                                item.Selected = False
+                                Try
+                                    fim.Text = endText : Leave(fim)
+                                    afterEnd = {ini.Text, fim.Text}
+                                    ini.Text = startText : Leave(ini)
+                                    afterStart = {ini.Text, fim.Text}
+                                Catch ex As Exception
+                                    failure = ex
+                                End Try
+                                rowAfter = {item.SubItems(3).Text, item.SubItems(4).Text}
+                            End Sub)
+        Xunit.Assert.Null(failure)
+        Xunit.Assert.Equal(row, rowAfter)
+        Xunit.Assert.Equal({row(0), ""}, afterEnd)
+        Xunit.Assert.Equal({"", ""}, afterStart)
+        Xunit.Assert.Empty(Messages)
+    End Sub
+
     ''' <summary>The report as the Excel stand-in saved it: rows of tab-separated cells.</summary>
     Public Function ReadReport(ByVal path As String) As String()()
         Return IO.File.ReadAllLines(path).Select(Function(l) l.Split(ControlChars.Tab)).ToArray()

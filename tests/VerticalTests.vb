@@ -91,33 +91,7 @@ Public Class VerticalClearedSelectionTests
 
     <Fact>
     Public Sub StationBoxTypedAndLeftAfterTheSelectionIsClearedIsEmptiedAndTheRowKept()
-        OpenDrawing("drawing.xml")
-        Dim failure As Exception = Nothing
-        Dim row As String() = Nothing, rowAfter As String() = Nothing
-        Dim afterEnd As String() = Nothing, afterStart As String() = Nothing
-        ' Clicking an empty area of the list clears the selection; both boxes stay enabled.
-        RunCommand("VERTICAL", Sub(f)
-                                   Dim item = Control(Of ListView)(f, "ListView").Items(0)
-                                   Dim ini = Control(Of TextBox)(f, "StartStaEdit"), fim = Control(Of TextBox)(f, "EndStaEdit")
-                                   item.Selected = True
-                                   row = {item.SubItems(3).Text, item.SubItems(4).Text}
-                                   item.Selected = False
-                                   Try
-                                       fim.Text = "10+00.00" : Leave(fim)
-                                       afterEnd = {ini.Text, fim.Text}
-                                       ini.Text = "5+00.00" : Leave(ini)
-                                       afterStart = {ini.Text, fim.Text}
-                                   Catch ex As Exception
-                                       failure = ex
-                                   End Try
-                                   rowAfter = {item.SubItems(3).Text, item.SubItems(4).Text}
-                               End Sub)
-        Assert.Null(failure)
-        Assert.Equal(row, rowAfter)
-        ' With no row to check against, the box left is the one emptied.
-        Assert.Equal({row(0), ""}, afterEnd)
-        Assert.Equal({"", ""}, afterStart)
-        Assert.Empty(Messages)
+        AssertStationBoxesIgnoreAClearedSelection("VERTICAL", 0, "10+00.00", "5+00.00")
     End Sub
 
 End Class
