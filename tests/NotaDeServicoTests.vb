@@ -15,9 +15,7 @@ Public Class NotaDeServicoTests
                                         Control(Of TextBox)(f, "PrefixoEdit").Text = "NS"
                                         Click(f, "ExecuteButton")
                                     End Sub)
-        Dim saved As String = IO.Path.Combine(folder, "saved.xml")
-        Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database.SaveAs(saved)
-        Dim layouts = XDocument.Load(saved).Root.Element("Layouts").Elements().ToList()
+        Dim layouts = SavedLayouts(folder)
         Assert.Equal({"Model", "NS_E0", "NS_E1"}, layouts.Select(Function(l) l.@Name))
 
         ' E1, station 20 (assembly A), profile at 100.4, ground at 99.4 across the ±6 swath. Its
