@@ -39,6 +39,22 @@ Public Module Harness
         m.Invoke(Nothing, Nothing)
     End Sub
 
+    ''' <summary>Runs a command as RunCommand does, with the thread's culture set to culture. Util
+    ''' splits Str's text on Ponto, the separator the commands read once, when first used: it is kept "."
+    ''' for the run, so that only the report runs under culture.</summary>
+    Public Sub RunCommandUnder(ByVal culture As String, ByVal name As String, ByVal act As Action(Of Form))
+        Dim ponto As String = Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto
+        Dim current As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto = "."
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(culture)
+        Try
+            RunCommand(name, act)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = current
+            Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto = ponto
+        End Try
+    End Sub
+
     Private Pending As Action(Of Form)
 
     ''' <summary>Closes message boxes, keeping their text, and acts once on the command's form.</summary>

@@ -68,16 +68,7 @@ Public Class HorizontalPorEstacaEndTests
     <Fact>
     Public Sub HorizontalPorEstacaKeepsTheEndStationsFractionUnderACommaCulture()
         Dim folder As String = OpenDrawing("drawing.xml")
-        ' Util splits Str's text at Ponto, which the commands take from the culture when first used:
-        ' keep the one the other runs have, so that only the report runs under pt-BR.
-        Dim ponto As String = Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        Try
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
-            RunCommand("HORIZONTALPORESTACA", Sub(f) Click(f, "ExecuteButton"))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        RunCommandUnder("pt-BR", "HORIZONTALPORESTACA", Sub(f) Click(f, "ExecuteButton"))
         Dim rows = ReadReport(IO.Path.Combine(folder, "RelHorizontalporEstaca.xls"))
         Dim eixo As Integer = Array.FindIndex(rows, Function(r) r(0) = "Alinhamento: Eixo Principal")
         ' Eixo Principal ends at 1274.092 m, written with pt-BR's decimal comma.

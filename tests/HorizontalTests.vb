@@ -102,16 +102,7 @@ Public Class HorizontalCultureTests
     <Fact>
     Public Sub HorizontalKeepsTheEndStationsFractionUnderACommaCulture()
         Dim folder As String = OpenDrawing("horizontal.xml")
-        ' Util splits Str's text at Ponto, which the commands take from the culture when first used:
-        ' keep the one the other runs have, so that only the report runs under pt-BR.
-        Dim ponto As String = Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        Try
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
-            RunCommand("HORIZONTAL", Sub(f) Click(f, "ExecuteButton"))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        RunCommandUnder("pt-BR", "HORIZONTAL", Sub(f) Click(f, "ExecuteButton"))
         Dim rows = ReadReport(IO.Path.Combine(folder, "RelAlinhamentoHorizontal.xls"))
         ' Espiral ends at the ET of its spiral-curve-spiral, 533.833 m: its one row becomes FIM.
         Dim espiral As Integer = Array.FindIndex(rows, Function(r) r(0) = "Alinhamento: Espiral")

@@ -48,23 +48,13 @@ Public Class VerticalPorEstacaTests
 
     <Fact>
     Public Sub VerticalPorEstacaUnderCommaCultureKeepsFractionalStations()
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        ' Util splits Str's text on Ponto, the separator read when the plug-in loaded: keep it ".".
-        Dim ponto As String = Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto
         Dim estacas As New List(Of String())
         For Each name As String In {"en-US", "pt-BR"}
             Dim folder As String = OpenDrawing("drawing.xml")
-            Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto = "."
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
-            Try
-                RunCommand("VERTICALPORESTACA", Sub(f)
-                                                    Control(Of Windows.Forms.ListView)(f, "ListView").Items(0).Checked = False
-                                                    Click(f, "ExecuteButton")
-                                                End Sub)
-            Finally
-                Threading.Thread.CurrentThread.CurrentCulture = culture
-                Global.C3DDLL.C3DDLL.DLLC3DDLLCommands.Ponto = ponto
-            End Try
+            RunCommandUnder(name, "VERTICALPORESTACA", Sub(f)
+                                                           Control(Of Windows.Forms.ListView)(f, "ListView").Items(0).Checked = False
+                                                           Click(f, "ExecuteButton")
+                                                       End Sub)
             estacas.Add(ReadReport(IO.Path.Combine(folder, "RelVerticalporEstaca.xls")).Select(Function(r) r(0).Replace(",", ".")).ToArray())
         Next
         ' Trecho's start (150.5) and end (1130.5) keep their half metre.

@@ -53,13 +53,7 @@ Public Class VerticalTests
     <Fact>
     Public Sub VerticalUnderCommaCultureKeepsFractionalGrades()
         Dim folder As String = OpenDrawing("drawing.xml")
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
-        Try
-            RunCommand("VERTICAL", Sub(f) Click(f, "ExecuteButton"))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        RunCommandUnder("pt-BR", "VERTICAL", Sub(f) Click(f, "ExecuteButton"))
         Dim rows = ReadReport(IO.Path.Combine(folder, "RelAlinhamentoVertical.xls"))
         Dim pcv = rows(Array.FindIndex(rows, Function(r) r.Length > 1 AndAlso r(1) = "PCV"))
         ' Grades 2 % and -2.2 % (not -2 %): Fmáx = 100 * -4.2 / 800, K = -4.2 / 200.
