@@ -925,7 +925,7 @@ proximaSampleline:
         Dim oKeysRight As Object
         Dim elevacaoEixo As Double
         Dim myKey As Object
-        Dim asd2 As Object
+        Dim lastKey As Object
         Dim linha2 As Integer
         Dim qntdLinhaSampline As Integer
         Dim listaOffsetsLeft As Object
@@ -1017,7 +1017,7 @@ proximaSampleline:
                     oKeysLeft = New Scripting.Dictionary
                     oKeysRight = New Scripting.Dictionary
 
-                    asd2 = 1.0#
+                    lastKey = 1.0#
                     Dim myColsLeft(3) As String
                     Dim myColsRight(3) As String
                     contaDireita = 0
@@ -1025,11 +1025,11 @@ proximaSampleline:
 
                     For linha2 = UBound(listaOffsetsLeft) To 0 Step -1
                         myKey = listaOffsetsLeft(linha2)
-                        ' Keys within 0.01 of the previous key are skipped, and asd2 moves even on
+                        ' Keys within 0.01 of the previous key are skipped, and lastKey moves even on
                         ' skipped keys. So 2.000, 2.008, 2.016 keep only 2.000. The start values
                         ' 1.0 and -1.0 lie at least 1 away from every key on their side, so the
                         ' first key is always kept.
-                        If Math.Abs(myKey - asd2) > 0.01 Then
+                        If Math.Abs(myKey - lastKey) > 0.01 Then
                             last2Off = lastOff
                             last2Elev = lastElev
 
@@ -1052,13 +1052,13 @@ proximaSampleline:
                             columnCont = columnCont + 1
                             contaEsquerda = contaEsquerda + 1
                         End If
-                        asd2 = myKey
+                        lastKey = myKey
                     Next
 
-                    asd2 = -1.0#
+                    lastKey = -1.0#
 
                     For Each myKey In listaOffsetsRight
-                        If Math.Abs(myKey - asd2) > 0.01 Then
+                        If Math.Abs(myKey - lastKey) > 0.01 Then
                             last2OffRight = lastOffRight
                             last2ElevRight = lastElevRight
 
@@ -1084,7 +1084,7 @@ proximaSampleline:
                             columnCont = columnCont + 1
                             contaDireita = contaDireita + 1
                         End If
-                        asd2 = myKey
+                        lastKey = myKey
                     Next
 
                     qntdLinhaSampline = sampleLine.SectionViews.Count
@@ -1215,7 +1215,7 @@ proximaSampleline:
         Dim oKeysLeft As Object
         Dim oKeysRight As Object
         Dim myKey As Object
-        Dim asd2 As Object
+        Dim lastKey As Object
         Dim linha2 As Integer
         Dim lastElev As Double
         Dim lastOff As Double
@@ -1304,13 +1304,13 @@ proximaSampleline:
                 oKeysLeft = New Scripting.Dictionary
                 oKeysRight = New Scripting.Dictionary
 
-                asd2 = 1.0#
+                lastKey = 1.0#
                 Dim myColsLeft(3) As String
                 Dim myColsRight(3) As String
 
                 For linha2 = UBound(listaOffsetsLeft) To 0 Step -1
                     myKey = listaOffsetsLeft(linha2)
-                    If Math.Abs(myKey - asd2) > 0.01 Then
+                    If Math.Abs(myKey - lastKey) > 0.01 Then
                         last2Off = lastOff
                         last2Elev = lastElev
 
@@ -1325,13 +1325,13 @@ proximaSampleline:
                         lastOff = myRegLeft(nOffsetIndex)
                         lastElev = myRegLeft(nElevIndex)
                     End If
-                    asd2 = myKey
+                    lastKey = myKey
                 Next
 
-                asd2 = -1.0#
+                lastKey = -1.0#
 
                 For Each myKey In listaOffsetsRight
-                    If Math.Abs(myKey - asd2) > 0.01 Then
+                    If Math.Abs(myKey - lastKey) > 0.01 Then
                         last2OffRight = lastOffRight
                         last2ElevRight = lastElevRight
 
@@ -1346,7 +1346,7 @@ proximaSampleline:
                         lastOffRight = myRegRight(nOffsetIndex)
                         lastElevRight = myRegRight(nElevIndex)
                     End If
-                    asd2 = myKey
+                    lastKey = myKey
                 Next
 
                 ponto(nLeftEndIndex) = GetEndColumInfo(last2Off, last2Elev, lastOff, lastElev)
