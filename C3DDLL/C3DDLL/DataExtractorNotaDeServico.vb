@@ -1036,15 +1036,15 @@ proximaSampleline:
                             myRegLeft = subtractionDict.Item(myKey)
                             ' Only the oKeys entries get settings-formatted text; matrizPontoCota
                             ' stores the raw Doubles.
-                            myColsLeft(1) = FormatDistSettings(myRegLeft(1))
-                            myColsLeft(2) = FormatElevSettings(myRegLeft(2))
-                            myColsLeft(0) = myRegLeft(0)
-                            myColsLeft(3) = myRegLeft(3)
+                            myColsLeft(nOffsetIndex) = FormatDistSettings(myRegLeft(nOffsetIndex))
+                            myColsLeft(nElevIndex) = FormatElevSettings(myRegLeft(nElevIndex))
+                            myColsLeft(nCodeIndex) = myRegLeft(nCodeIndex)
+                            myColsLeft(nSlopeIndex) = myRegLeft(nSlopeIndex)
 
                             oKeysLeft.Add(myKey, myColsLeft)
 
-                            lastOff = myRegLeft(1)
-                            lastElev = myRegLeft(2)
+                            lastOff = myRegLeft(nOffsetIndex)
+                            lastElev = myRegLeft(nElevIndex)
 
                             matrizPontoCota(countLines, columnCont) = lastOff
                             columnCont = columnCont + 1
@@ -1063,15 +1063,15 @@ proximaSampleline:
                             last2ElevRight = lastElevRight
 
                             myRegRight = additionDict.Item(myKey)
-                            myColsRight(1) = FormatDistSettings(myRegRight(1))
-                            myColsRight(2) = FormatElevSettings(myRegRight(2))
-                            myColsRight(0) = myRegRight(0)
-                            myColsRight(3) = myRegRight(3)
+                            myColsRight(nOffsetIndex) = FormatDistSettings(myRegRight(nOffsetIndex))
+                            myColsRight(nElevIndex) = FormatElevSettings(myRegRight(nElevIndex))
+                            myColsRight(nCodeIndex) = myRegRight(nCodeIndex)
+                            myColsRight(nSlopeIndex) = myRegRight(nSlopeIndex)
 
                             oKeysRight.Add(myKey, myColsRight)
 
-                            lastOffRight = myRegRight(1)
-                            lastElevRight = myRegRight(2)
+                            lastOffRight = myRegRight(nOffsetIndex)
+                            lastElevRight = myRegRight(nElevIndex)
 
                             matrizPontoCota(countLines, columnCont) = lastOffRight
                             columnCont = columnCont + 1
@@ -1315,10 +1315,10 @@ proximaSampleline:
                         last2Elev = lastElev
 
                         myRegLeft = subtractionDict.Item(myKey)
-                        myColsLeft(1) = FormatDistSettings(myRegLeft(1))
-                        myColsLeft(2) = FormatElevSettings(myRegLeft(2))
-                        myColsLeft(0) = myRegLeft(0)
-                        myColsLeft(3) = myRegLeft(3)
+                        myColsLeft(nOffsetIndex) = FormatDistSettings(myRegLeft(nOffsetIndex))
+                        myColsLeft(nElevIndex) = FormatElevSettings(myRegLeft(nElevIndex))
+                        myColsLeft(nCodeIndex) = myRegLeft(nCodeIndex)
+                        myColsLeft(nSlopeIndex) = myRegLeft(nSlopeIndex)
 
                         oKeysLeft.Add(myKey, myColsLeft)
 
@@ -1336,10 +1336,10 @@ proximaSampleline:
                         last2ElevRight = lastElevRight
 
                         myRegRight = additionDict.Item(myKey)
-                        myColsRight(1) = FormatDistSettings(myRegRight(1))
-                        myColsRight(2) = FormatElevSettings(myRegRight(2))
-                        myColsRight(0) = myRegRight(0)
-                        myColsRight(3) = myRegRight(3)
+                        myColsRight(nOffsetIndex) = FormatDistSettings(myRegRight(nOffsetIndex))
+                        myColsRight(nElevIndex) = FormatElevSettings(myRegRight(nElevIndex))
+                        myColsRight(nCodeIndex) = myRegRight(nCodeIndex)
+                        myColsRight(nSlopeIndex) = myRegRight(nSlopeIndex)
 
                         oKeysRight.Add(myKey, myColsRight)
 
