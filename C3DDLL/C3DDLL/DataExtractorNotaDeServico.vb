@@ -898,7 +898,7 @@ proximaSampleline:
         Dim designProf As Double
         Dim lastStation As Double
 
-        Dim hscriptExtract As Boolean = False
+        Dim extracted As Boolean = False
         g_oSlopeStakeData.RemoveAll()
         lastStation = -0.1122323323E+07
 
@@ -1136,11 +1136,11 @@ proximaSampleline:
 
             ' countLines is passed as qtdeSampleLines.
             montaLayout(oCorridor, oBaseline, oSampleLineGroups, stationStart, stationEnd, sCodeName, linhaMatrizDireita, colunaMatrizDireita, linhaMatrizEsquerda, colunaMatrizEsquerda, controlaSecao, nomeTemplate, trecho, tituloProjeto, txtPrefixo, countLines)
-            hscriptExtract = True
+            extracted = True
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
-        Return hscriptExtract
+        Return extracted
     End Function
 
     ''' <summary>
