@@ -1294,66 +1294,66 @@ Public Module DataExtractorAlinhamentoHorizontal
                     matrizPontosExtras(linhaPontosExtras, 10) = oSpiral.ShortTangent
 
                 Case Autodesk.AECC.Interop.Land.AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup
-                    Dim oIEE As Autodesk.AECC.Interop.Land.AeccAlignmentSCSGroup
-                    oIEE = oAlignment.Entities.Item(i)
+                    Dim oSpiralCurveSpiral As Autodesk.AECC.Interop.Land.AeccAlignmentSCSGroup
+                    oSpiralCurveSpiral = oAlignment.Entities.Item(i)
 
-                    matrizPontosExtras(linhaPontosExtras, 2) = oIEE.SpiralIn.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 3) = oIEE.SpiralIn.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 5) = oIEE.SpiralIn.Length
-                    matrizPontosExtras(linhaPontosExtras, 6) = oIEE.SpiralIn.Delta
-                    matrizPontosExtras(linhaPontosExtras, 7) = oIEE.SpiralIn.TotalX
-                    matrizPontosExtras(linhaPontosExtras, 8) = oIEE.SpiralIn.TotalY
-                    matrizPontosExtras(linhaPontosExtras, 9) = oIEE.SpiralIn.LongTangent
-                    matrizPontosExtras(linhaPontosExtras, 10) = oIEE.SpiralIn.ShortTangent
+                    matrizPontosExtras(linhaPontosExtras, 2) = oSpiralCurveSpiral.SpiralIn.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 3) = oSpiralCurveSpiral.SpiralIn.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 5) = oSpiralCurveSpiral.SpiralIn.Length
+                    matrizPontosExtras(linhaPontosExtras, 6) = oSpiralCurveSpiral.SpiralIn.Delta
+                    matrizPontosExtras(linhaPontosExtras, 7) = oSpiralCurveSpiral.SpiralIn.TotalX
+                    matrizPontosExtras(linhaPontosExtras, 8) = oSpiralCurveSpiral.SpiralIn.TotalY
+                    matrizPontosExtras(linhaPontosExtras, 9) = oSpiralCurveSpiral.SpiralIn.LongTangent
+                    matrizPontosExtras(linhaPontosExtras, 10) = oSpiralCurveSpiral.SpiralIn.ShortTangent
 
-                    matrizPontosExtras(linhaPontosExtras, 15) = oIEE.SpiralOut.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 16) = oIEE.SpiralOut.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 17) = oIEE.SpiralOut.Length
-                    matrizPontosExtras(linhaPontosExtras, 18) = oIEE.SpiralOut.Delta
-                    matrizPontosExtras(linhaPontosExtras, 19) = oIEE.SpiralOut.TotalX
-                    matrizPontosExtras(linhaPontosExtras, 20) = oIEE.SpiralOut.TotalY
-                    matrizPontosExtras(linhaPontosExtras, 21) = oIEE.SpiralOut.LongTangent
-                    matrizPontosExtras(linhaPontosExtras, 22) = oIEE.SpiralOut.ShortTangent
+                    matrizPontosExtras(linhaPontosExtras, 15) = oSpiralCurveSpiral.SpiralOut.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 16) = oSpiralCurveSpiral.SpiralOut.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 17) = oSpiralCurveSpiral.SpiralOut.Length
+                    matrizPontosExtras(linhaPontosExtras, 18) = oSpiralCurveSpiral.SpiralOut.Delta
+                    matrizPontosExtras(linhaPontosExtras, 19) = oSpiralCurveSpiral.SpiralOut.TotalX
+                    matrizPontosExtras(linhaPontosExtras, 20) = oSpiralCurveSpiral.SpiralOut.TotalY
+                    matrizPontosExtras(linhaPontosExtras, 21) = oSpiralCurveSpiral.SpiralOut.LongTangent
+                    matrizPontosExtras(linhaPontosExtras, 22) = oSpiralCurveSpiral.SpiralOut.ShortTangent
 
 
                     ' In a spiral-curve-spiral group, the same three-decimal check decides whether
                     ' the arc stays on the spirals' row. If the directions differ, the arc goes to
                     ' a new row without the spiral data.
                     If matrizPontosExtras(linhaPontosExtras, 3) <> Nothing Then
-                        If Format(matrizPontosExtras(linhaPontosExtras, 3), "#0.000") <> Format(oIEE.Arc.StartDirection, "#0.000") Then
+                        If Format(matrizPontosExtras(linhaPontosExtras, 3), "#0.000") <> Format(oSpiralCurveSpiral.Arc.StartDirection, "#0.000") Then
                             linhaPontosExtras = linhaPontosExtras + 1
                         End If
                     End If
 
-                    matrizPontosExtras(linhaPontosExtras, 0) = oIEE.Arc.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 1) = oIEE.Arc.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 4) = oIEE.Arc.Radius
-                    matrizPontosExtras(linhaPontosExtras, 12) = oIEE.Arc.Delta
-                    matrizPontosExtras(linhaPontosExtras, 13) = oIEE.Arc.ExternalTangent
-                    matrizPontosExtras(linhaPontosExtras, 14) = oIEE.Arc.Length
-                    matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(oIEE.Arc.DeflectedAngle)
+                    matrizPontosExtras(linhaPontosExtras, 0) = oSpiralCurveSpiral.Arc.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 1) = oSpiralCurveSpiral.Arc.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 4) = oSpiralCurveSpiral.Arc.Radius
+                    matrizPontosExtras(linhaPontosExtras, 12) = oSpiralCurveSpiral.Arc.Delta
+                    matrizPontosExtras(linhaPontosExtras, 13) = oSpiralCurveSpiral.Arc.ExternalTangent
+                    matrizPontosExtras(linhaPontosExtras, 14) = oSpiralCurveSpiral.Arc.Length
+                    matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(oSpiralCurveSpiral.Arc.DeflectedAngle)
                     linhaPontosExtras = linhaPontosExtras + 1
 
                 Case Autodesk.AECC.Interop.Land.AeccAlignmentEntityType.aeccSpiralCurveGroup
-                    Dim oEE As Autodesk.AECC.Interop.Land.AeccAlignmentSCGroup
-                    oEE = oAlignment.Entities.Item(i)
+                    Dim oSpiralCurve As Autodesk.AECC.Interop.Land.AeccAlignmentSCGroup
+                    oSpiralCurve = oAlignment.Entities.Item(i)
 
-                    matrizPontosExtras(linhaPontosExtras, 2) = oEE.SpiralIn.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 3) = oEE.SpiralIn.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 5) = oEE.SpiralIn.Length
-                    matrizPontosExtras(linhaPontosExtras, 6) = oEE.SpiralIn.Delta
-                    matrizPontosExtras(linhaPontosExtras, 7) = oEE.SpiralIn.TotalX
-                    matrizPontosExtras(linhaPontosExtras, 8) = oEE.SpiralIn.TotalY
-                    matrizPontosExtras(linhaPontosExtras, 9) = oEE.SpiralIn.LongTangent
-                    matrizPontosExtras(linhaPontosExtras, 10) = oEE.SpiralIn.ShortTangent
+                    matrizPontosExtras(linhaPontosExtras, 2) = oSpiralCurve.SpiralIn.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 3) = oSpiralCurve.SpiralIn.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 5) = oSpiralCurve.SpiralIn.Length
+                    matrizPontosExtras(linhaPontosExtras, 6) = oSpiralCurve.SpiralIn.Delta
+                    matrizPontosExtras(linhaPontosExtras, 7) = oSpiralCurve.SpiralIn.TotalX
+                    matrizPontosExtras(linhaPontosExtras, 8) = oSpiralCurve.SpiralIn.TotalY
+                    matrizPontosExtras(linhaPontosExtras, 9) = oSpiralCurve.SpiralIn.LongTangent
+                    matrizPontosExtras(linhaPontosExtras, 10) = oSpiralCurve.SpiralIn.ShortTangent
 
-                    matrizPontosExtras(linhaPontosExtras, 0) = oEE.ArcOut.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 1) = oEE.ArcOut.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 4) = oEE.ArcOut.Radius
-                    matrizPontosExtras(linhaPontosExtras, 12) = oEE.ArcOut.Delta
-                    matrizPontosExtras(linhaPontosExtras, 13) = oEE.ArcOut.ExternalTangent
-                    matrizPontosExtras(linhaPontosExtras, 14) = oEE.ArcOut.Length
-                    matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(oEE.ArcOut.DeflectedAngle)
+                    matrizPontosExtras(linhaPontosExtras, 0) = oSpiralCurve.ArcOut.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 1) = oSpiralCurve.ArcOut.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 4) = oSpiralCurve.ArcOut.Radius
+                    matrizPontosExtras(linhaPontosExtras, 12) = oSpiralCurve.ArcOut.Delta
+                    matrizPontosExtras(linhaPontosExtras, 13) = oSpiralCurve.ArcOut.ExternalTangent
+                    matrizPontosExtras(linhaPontosExtras, 14) = oSpiralCurve.ArcOut.Length
+                    matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(oSpiralCurve.ArcOut.DeflectedAngle)
                     linhaPontosExtras = linhaPontosExtras + 1
 
                 ' The outgoing spiral is stored in the incoming-spiral columns 2–10. It prints in
