@@ -1415,7 +1415,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                     ' exceeds the first term, the square root of the negative number gives NaN.
                     PI = Math.Pow(xa - xb, 2) - (Math.Pow(ya, 2))
                     P = Math.Pow(PI, 0.5)
-                    totalEstacao10 = Convert.ToDouble(P)
+                    totalEstacao10 = P
                 Else
                     totalEstacao10 = ""
                 End If
@@ -1476,7 +1476,7 @@ Public Module DataExtractorAlinhamentoHorizontal
                     xb = matrizPontosExtras(i, 21)
                     PI = Math.Pow(xa - xb, 2) - (Math.Pow(ya, 2))
                     P = Math.Pow(PI, 0.5)
-                    totalEstacao10 = Convert.ToDouble(P)
+                    totalEstacao10 = P
                 Else
                     totalEstacao10 = ""
                 End If
