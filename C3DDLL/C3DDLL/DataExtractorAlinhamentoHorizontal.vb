@@ -558,7 +558,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         indList = 0
         indLP = 0
         indTA = 0
-        Dim totalEstacao10 As String
+        Dim valorTs As String
 
         If matrizPontosNotaveis(0, 0) IsNot Nothing Then
             ' Merges two station lists into matrizTodasEstruturas, walking each forward once:
@@ -1382,7 +1382,7 @@ Public Module DataExtractorAlinhamentoHorizontal
             End Select
         Next
 
-        Dim totalEstacao10 As String
+        Dim valorTs As String
         ReDim matrizFinalPE(pAlignStations.Count, 15)
         ReDim matrizFinalPERowSpan(pAlignStations.Count, 15)
         linhaFinalPE = 0
@@ -1415,9 +1415,9 @@ Public Module DataExtractorAlinhamentoHorizontal
                     ' exceeds the first term, the square root of the negative number gives NaN.
                     PI = Math.Pow(xa - xb, 2) - (Math.Pow(ya, 2))
                     P = Math.Pow(PI, 0.5)
-                    totalEstacao10 = P
+                    valorTs = P
                 Else
-                    totalEstacao10 = ""
+                    valorTs = ""
                 End If
 
                 If matrizPontosExtras(i, 5) <> Nothing Then
@@ -1458,8 +1458,8 @@ Public Module DataExtractorAlinhamentoHorizontal
                     matrizFinalPE(linhaFinalPE, 7) = ""
                 End If
 
-                If totalEstacao10 <> "" Then
-                    matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(totalEstacao10)
+                If valorTs <> "" Then
+                    matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(valorTs)
                 Else
                     matrizFinalPE(linhaFinalPE, 8) = ""
                 End If
@@ -1476,9 +1476,9 @@ Public Module DataExtractorAlinhamentoHorizontal
                     xb = matrizPontosExtras(i, 21)
                     PI = Math.Pow(xa - xb, 2) - (Math.Pow(ya, 2))
                     P = Math.Pow(PI, 0.5)
-                    totalEstacao10 = P
+                    valorTs = P
                 Else
-                    totalEstacao10 = ""
+                    valorTs = ""
                 End If
 
 
@@ -1517,8 +1517,8 @@ Public Module DataExtractorAlinhamentoHorizontal
                 Else
                     matrizFinalPE(linhaFinalPE, 7) = ""
                 End If
-                If totalEstacao10 <> "" Then
-                    matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(totalEstacao10)
+                If valorTs <> "" Then
+                    matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(valorTs)
                 Else
                     matrizFinalPE(linhaFinalPE, 8) = ""
                 End If
