@@ -826,8 +826,8 @@ Public Module DataExtractorAlinhamentoHorizontal
 
         Dim indice As Integer
         indice = 1
-        Dim indAZM, indPontosNotaveis As Integer
-        indAZM = 0
+        Dim indCurva, indPontosNotaveis As Integer
+        indCurva = 0
         indPontosNotaveis = 0
 
         linha = 0
@@ -895,7 +895,7 @@ Public Module DataExtractorAlinhamentoHorizontal
             linhaAZM = 1
 
 
-            indAZM = 0
+            indCurva = 0
             indPontosNotaveis = 0
 
         Else
@@ -965,7 +965,7 @@ Public Module DataExtractorAlinhamentoHorizontal
 
             ' INÍCIO already shows row 0's points and arc centre, so those cursors start at 1. Its
             ' direction cells were left blank, so the direction cursor starts at 0.
-            indAZM = 1
+            indCurva = 1
             indPontosNotaveis = 1
             linhaAZM = 0
         End If
@@ -1004,14 +1004,14 @@ Public Module DataExtractorAlinhamentoHorizontal
                 linhaAZM = linhaAZM + 1
             End If
 
-            If matrizTodasEstruturas(indAZM, 19) IsNot Nothing Then
-                dadosfinais(linha, 4) = CDbl(matrizTodasEstruturas(indAZM, 19))
-                dadosfinais(linha + 1, 4) = CDbl(matrizTodasEstruturas(indAZM, 20))
-                indAZM = indAZM + 1
+            If matrizTodasEstruturas(indCurva, 19) IsNot Nothing Then
+                dadosfinais(linha, 4) = CDbl(matrizTodasEstruturas(indCurva, 19))
+                dadosfinais(linha + 1, 4) = CDbl(matrizTodasEstruturas(indCurva, 20))
+                indCurva = indCurva + 1
             Else
                 dadosfinais(linha, 4) = ""
                 dadosfinais(linha + 1, 4) = ""
-                indAZM = indAZM + 1
+                indCurva = indCurva + 1
             End If
 
             If matrizTodasEstruturas(indPontosNotaveis, 0) IsNot Nothing Then
