@@ -1082,12 +1082,12 @@ Namespace C3DDLL
 
         ''' <summary>
         ''' Writes one point's entries (code, offset, elevation, slope), or an end's (cut or fill,
-        ''' distance, slope), down column controle2 of the block starting at minhaLinha.
+        ''' distance, slope), down column coluna of the block starting at minhaLinha.
         ''' </summary>
-        Private Sub WriteOneTableRow(ByVal arrData As Object, ByVal controle2 As Integer)
+        Private Sub WriteOneTableRow(ByVal arrData As Object, ByVal coluna As Integer)
             Dim i As Integer
             For i = 0 To UBound(arrData)
-                matrizExcel(minhaLinha + i, controle2, 0) = arrData(i)
+                matrizExcel(minhaLinha + i, coluna, 0) = arrData(i)
             Next
         End Sub
 
@@ -1095,15 +1095,15 @@ Namespace C3DDLL
         ''' <summary>
         ''' Writes the station row at minhaLinha, tagged "C" (the "Estaca:" label) and "D" (estaca
         ''' in column 2), then starts the block on the next row, tagged "B", with arrData's
-        ''' captions down column controle2.
+        ''' captions down column coluna.
         ''' </summary>
-        Private Sub WriteOneTableRow2(ByVal arrData As Object, ByVal controle2 As Integer, ByVal estaca As String)
+        Private Sub WriteOneTableRow2(ByVal arrData As Object, ByVal coluna As Integer, ByVal estaca As String)
             matrizExcel(minhaLinha, 1, 1) = "C"
             matrizExcel(minhaLinha, 2, 0) = estaca
             matrizExcel(minhaLinha, 2, 1) = "D"
             minhaLinha = minhaLinha + 1
             matrizExcel(minhaLinha, 0, 1) = "B"
-            WriteOneTableRow(arrData, controle2)
+            WriteOneTableRow(arrData, coluna)
         End Sub
 
         Private Sub preencheCells(ByRef xlWorkSheet As Microsoft.Office.Interop.Excel.Worksheet, ByRef lin As Long, ByRef col As Integer, ByVal desloc As Integer)
