@@ -1179,7 +1179,7 @@ Namespace C3DDLL
         Private Sub preencheExcel(ByRef xlWorkSheet As Microsoft.Office.Interop.Excel.Worksheet)
 
             Dim j As Long = 0
-            Dim i1 As Integer = 0
+            Dim desloc As Integer = 0
             Dim i As Integer
             Dim rang As Microsoft.Office.Interop.Excel.Range
 
@@ -1195,9 +1195,9 @@ Namespace C3DDLL
                     If matrizExcel(j, i, 0) = "EIXO" Then
                         ' The shift moves the "EIXO" column to matrizExcelLastCol1 + 1. For
                         ' example, with matrizExcelLastCol1 = 6 and "EIXO" in column 4, the shift
-                        ' is 3 and column 4 is written to column 7. If a row has no "EIXO", i1
+                        ' is 3 and column 4 is written to column 7. If a row has no "EIXO", desloc
                         ' keeps the previous row's shift, or 0 before the first match.
-                        i1 = matrizExcelLastCol1 - i + 1
+                        desloc = matrizExcelLastCol1 - i + 1
                         Exit For
                     End If
                 Next
@@ -1205,11 +1205,11 @@ Namespace C3DDLL
                 ' Within each row, the left block is written from its last column back to column
                 ' 1, and then the right block is written left to right.
                 For i = matrizExcelLastCol1 To 1 Step -1
-                    preencheCells(xlWorkSheet, j, i, i1)
+                    preencheCells(xlWorkSheet, j, i, desloc)
                 Next
 
                 For i = matrizExcelLastCol1 + 1 To matrizExcelLastCol2
-                    preencheCells(xlWorkSheet, j, i, i1)
+                    preencheCells(xlWorkSheet, j, i, desloc)
                 Next
 
             Next
