@@ -464,8 +464,8 @@ Namespace C3DDLL
                 lastrow = lastrow + 2
 
                 ' Inserir conteudo da tabela   
-                Dim hh, jw As Integer
-                jw = 0
+                Dim hh, extraRows As Integer
+                extraRows = 0
 
                 hh = -1
                 With xlWorkSheet
@@ -479,14 +479,14 @@ Namespace C3DDLL
 
                             If IsNothing(DataExtractorAlinhamentoVertical.matrizDadosFinaisRowSpan(i, j)) Then DataExtractorAlinhamentoVertical.matrizDadosFinaisRowSpan(i, j) = 0
 
-                            jw = DataExtractorAlinhamentoVertical.matrizDadosFinaisRowSpan(i, j)
-                            If jw > 0 Then jw = jw - 1
+                            extraRows = DataExtractorAlinhamentoVertical.matrizDadosFinaisRowSpan(i, j)
+                            If extraRows > 0 Then extraRows = extraRows - 1
 
                             ' A row span of n merges n cells downward from the current row. For
                             ' example, a span of 3 at row 20 merges rows 20 to 22. A span of 0 or
                             ' 1 leaves a single cell.
-                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + jw, j + 1))
-                            If jw > 0 Then targObj.Merge
+                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + extraRows, j + 1))
+                            If extraRows > 0 Then targObj.Merge
 
 
                             targObj.FormulaR1C1 = DataExtractorAlinhamentoVertical.matrizDadosFinais(i, j)
@@ -731,8 +731,8 @@ Namespace C3DDLL
                 lastrow = lastrow + 2
 
                 ' Inserir conteudo da tabela   
-                Dim hh, jw As Integer
-                jw = 0
+                Dim hh, extraRows As Integer
+                extraRows = 0
 
                 hh = -1
                 With xlWorkSheet
@@ -744,11 +744,11 @@ Namespace C3DDLL
 
                             If IsNothing(DataExtractorAlinhamentoHorizontal.dadosfinaisRowSpan(i, j)) Then DataExtractorAlinhamentoHorizontal.dadosfinaisRowSpan(i, j) = 0
 
-                            jw = DataExtractorAlinhamentoHorizontal.dadosfinaisRowSpan(i, j)
-                            If jw > 0 Then jw = jw - 1
+                            extraRows = DataExtractorAlinhamentoHorizontal.dadosfinaisRowSpan(i, j)
+                            If extraRows > 0 Then extraRows = extraRows - 1
 
-                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + jw, j + 1))
-                            If jw > 0 Then targObj.Merge
+                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + extraRows, j + 1))
+                            If extraRows > 0 Then targObj.Merge
 
 
                             targObj.FormulaR1C1 = DataExtractorAlinhamentoHorizontal.dadosfinais(i, j)
@@ -902,8 +902,8 @@ Namespace C3DDLL
 
 
                 ' Inserir conteudo da tabela   
-                Dim hh, jw As Integer
-                jw = 0
+                Dim hh, extraRows As Integer
+                extraRows = 0
                 hh = -1
                 With xlWorkSheet
                     ' The row count is read after the extraction call above. The same linhaFinal
@@ -916,11 +916,11 @@ Namespace C3DDLL
 
                             If IsNothing(DataExtractorAlinhamentoHorizontal.matrizFinalPERowSpan(i, j)) Then DataExtractorAlinhamentoHorizontal.matrizFinalPERowSpan(i, j) = 0
 
-                            jw = DataExtractorAlinhamentoHorizontal.matrizFinalPERowSpan(i, j)
-                            If jw > 0 Then jw = jw - 1
+                            extraRows = DataExtractorAlinhamentoHorizontal.matrizFinalPERowSpan(i, j)
+                            If extraRows > 0 Then extraRows = extraRows - 1
 
-                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + jw, j + 1))
-                            If jw > 0 Then targObj.Merge
+                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + extraRows, j + 1))
+                            If extraRows > 0 Then targObj.Merge
 
 
                             targObj.FormulaR1C1 = DataExtractorAlinhamentoHorizontal.matrizFinalPE(i, j)
