@@ -558,7 +558,7 @@ Public Module DataExtractorAlinhamentoHorizontal
         indList = 0
         indLP = 0
         indTA = 0
-        Dim totalEstacao10 As String
+        Dim valorTs As String
 
         If matrizPontosNotaveis(0, 0) IsNot Nothing Then
             ' Merges two station lists into matrizTodasEstruturas, walking each forward once:
@@ -826,8 +826,8 @@ Public Module DataExtractorAlinhamentoHorizontal
 
         Dim indice As Integer
         indice = 1
-        Dim indAZM, indPontosNotaveis As Integer
-        indAZM = 0
+        Dim indCurva, indPontosNotaveis As Integer
+        indCurva = 0
         indPontosNotaveis = 0
 
         linha = 0
@@ -895,7 +895,7 @@ Public Module DataExtractorAlinhamentoHorizontal
             linhaAZM = 1
 
 
-            indAZM = 0
+            indCurva = 0
             indPontosNotaveis = 0
 
         Else
@@ -965,7 +965,7 @@ Public Module DataExtractorAlinhamentoHorizontal
 
             ' INÍCIO already shows row 0's points and arc centre, so those cursors start at 1. Its
             ' direction cells were left blank, so the direction cursor starts at 0.
-            indAZM = 1
+            indCurva = 1
             indPontosNotaveis = 1
             linhaAZM = 0
         End If
@@ -1004,14 +1004,14 @@ Public Module DataExtractorAlinhamentoHorizontal
                 linhaAZM = linhaAZM + 1
             End If
 
-            If matrizTodasEstruturas(indAZM, 19) IsNot Nothing Then
-                dadosfinais(linha, 4) = CDbl(matrizTodasEstruturas(indAZM, 19))
-                dadosfinais(linha + 1, 4) = CDbl(matrizTodasEstruturas(indAZM, 20))
-                indAZM = indAZM + 1
+            If matrizTodasEstruturas(indCurva, 19) IsNot Nothing Then
+                dadosfinais(linha, 4) = CDbl(matrizTodasEstruturas(indCurva, 19))
+                dadosfinais(linha + 1, 4) = CDbl(matrizTodasEstruturas(indCurva, 20))
+                indCurva = indCurva + 1
             Else
                 dadosfinais(linha, 4) = ""
                 dadosfinais(linha + 1, 4) = ""
-                indAZM = indAZM + 1
+                indCurva = indCurva + 1
             End If
 
             If matrizTodasEstruturas(indPontosNotaveis, 0) IsNot Nothing Then
@@ -1294,66 +1294,66 @@ Public Module DataExtractorAlinhamentoHorizontal
                     matrizPontosExtras(linhaPontosExtras, 10) = oSpiral.ShortTangent
 
                 Case Autodesk.AECC.Interop.Land.AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup
-                    Dim oIEE As Autodesk.AECC.Interop.Land.AeccAlignmentSCSGroup
-                    oIEE = oAlignment.Entities.Item(i)
+                    Dim oSpiralCurveSpiral As Autodesk.AECC.Interop.Land.AeccAlignmentSCSGroup
+                    oSpiralCurveSpiral = oAlignment.Entities.Item(i)
 
-                    matrizPontosExtras(linhaPontosExtras, 2) = oIEE.SpiralIn.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 3) = oIEE.SpiralIn.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 5) = oIEE.SpiralIn.Length
-                    matrizPontosExtras(linhaPontosExtras, 6) = oIEE.SpiralIn.Delta
-                    matrizPontosExtras(linhaPontosExtras, 7) = oIEE.SpiralIn.TotalX
-                    matrizPontosExtras(linhaPontosExtras, 8) = oIEE.SpiralIn.TotalY
-                    matrizPontosExtras(linhaPontosExtras, 9) = oIEE.SpiralIn.LongTangent
-                    matrizPontosExtras(linhaPontosExtras, 10) = oIEE.SpiralIn.ShortTangent
+                    matrizPontosExtras(linhaPontosExtras, 2) = oSpiralCurveSpiral.SpiralIn.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 3) = oSpiralCurveSpiral.SpiralIn.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 5) = oSpiralCurveSpiral.SpiralIn.Length
+                    matrizPontosExtras(linhaPontosExtras, 6) = oSpiralCurveSpiral.SpiralIn.Delta
+                    matrizPontosExtras(linhaPontosExtras, 7) = oSpiralCurveSpiral.SpiralIn.TotalX
+                    matrizPontosExtras(linhaPontosExtras, 8) = oSpiralCurveSpiral.SpiralIn.TotalY
+                    matrizPontosExtras(linhaPontosExtras, 9) = oSpiralCurveSpiral.SpiralIn.LongTangent
+                    matrizPontosExtras(linhaPontosExtras, 10) = oSpiralCurveSpiral.SpiralIn.ShortTangent
 
-                    matrizPontosExtras(linhaPontosExtras, 15) = oIEE.SpiralOut.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 16) = oIEE.SpiralOut.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 17) = oIEE.SpiralOut.Length
-                    matrizPontosExtras(linhaPontosExtras, 18) = oIEE.SpiralOut.Delta
-                    matrizPontosExtras(linhaPontosExtras, 19) = oIEE.SpiralOut.TotalX
-                    matrizPontosExtras(linhaPontosExtras, 20) = oIEE.SpiralOut.TotalY
-                    matrizPontosExtras(linhaPontosExtras, 21) = oIEE.SpiralOut.LongTangent
-                    matrizPontosExtras(linhaPontosExtras, 22) = oIEE.SpiralOut.ShortTangent
+                    matrizPontosExtras(linhaPontosExtras, 15) = oSpiralCurveSpiral.SpiralOut.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 16) = oSpiralCurveSpiral.SpiralOut.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 17) = oSpiralCurveSpiral.SpiralOut.Length
+                    matrizPontosExtras(linhaPontosExtras, 18) = oSpiralCurveSpiral.SpiralOut.Delta
+                    matrizPontosExtras(linhaPontosExtras, 19) = oSpiralCurveSpiral.SpiralOut.TotalX
+                    matrizPontosExtras(linhaPontosExtras, 20) = oSpiralCurveSpiral.SpiralOut.TotalY
+                    matrizPontosExtras(linhaPontosExtras, 21) = oSpiralCurveSpiral.SpiralOut.LongTangent
+                    matrizPontosExtras(linhaPontosExtras, 22) = oSpiralCurveSpiral.SpiralOut.ShortTangent
 
 
                     ' In a spiral-curve-spiral group, the same three-decimal check decides whether
                     ' the arc stays on the spirals' row. If the directions differ, the arc goes to
                     ' a new row without the spiral data.
                     If matrizPontosExtras(linhaPontosExtras, 3) <> Nothing Then
-                        If Format(matrizPontosExtras(linhaPontosExtras, 3), "#0.000") <> Format(oIEE.Arc.StartDirection, "#0.000") Then
+                        If Format(matrizPontosExtras(linhaPontosExtras, 3), "#0.000") <> Format(oSpiralCurveSpiral.Arc.StartDirection, "#0.000") Then
                             linhaPontosExtras = linhaPontosExtras + 1
                         End If
                     End If
 
-                    matrizPontosExtras(linhaPontosExtras, 0) = oIEE.Arc.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 1) = oIEE.Arc.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 4) = oIEE.Arc.Radius
-                    matrizPontosExtras(linhaPontosExtras, 12) = oIEE.Arc.Delta
-                    matrizPontosExtras(linhaPontosExtras, 13) = oIEE.Arc.ExternalTangent
-                    matrizPontosExtras(linhaPontosExtras, 14) = oIEE.Arc.Length
-                    matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(oIEE.Arc.DeflectedAngle)
+                    matrizPontosExtras(linhaPontosExtras, 0) = oSpiralCurveSpiral.Arc.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 1) = oSpiralCurveSpiral.Arc.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 4) = oSpiralCurveSpiral.Arc.Radius
+                    matrizPontosExtras(linhaPontosExtras, 12) = oSpiralCurveSpiral.Arc.Delta
+                    matrizPontosExtras(linhaPontosExtras, 13) = oSpiralCurveSpiral.Arc.ExternalTangent
+                    matrizPontosExtras(linhaPontosExtras, 14) = oSpiralCurveSpiral.Arc.Length
+                    matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(oSpiralCurveSpiral.Arc.DeflectedAngle)
                     linhaPontosExtras = linhaPontosExtras + 1
 
                 Case Autodesk.AECC.Interop.Land.AeccAlignmentEntityType.aeccSpiralCurveGroup
-                    Dim oEE As Autodesk.AECC.Interop.Land.AeccAlignmentSCGroup
-                    oEE = oAlignment.Entities.Item(i)
+                    Dim oSpiralCurve As Autodesk.AECC.Interop.Land.AeccAlignmentSCGroup
+                    oSpiralCurve = oAlignment.Entities.Item(i)
 
-                    matrizPontosExtras(linhaPontosExtras, 2) = oEE.SpiralIn.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 3) = oEE.SpiralIn.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 5) = oEE.SpiralIn.Length
-                    matrizPontosExtras(linhaPontosExtras, 6) = oEE.SpiralIn.Delta
-                    matrizPontosExtras(linhaPontosExtras, 7) = oEE.SpiralIn.TotalX
-                    matrizPontosExtras(linhaPontosExtras, 8) = oEE.SpiralIn.TotalY
-                    matrizPontosExtras(linhaPontosExtras, 9) = oEE.SpiralIn.LongTangent
-                    matrizPontosExtras(linhaPontosExtras, 10) = oEE.SpiralIn.ShortTangent
+                    matrizPontosExtras(linhaPontosExtras, 2) = oSpiralCurve.SpiralIn.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 3) = oSpiralCurve.SpiralIn.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 5) = oSpiralCurve.SpiralIn.Length
+                    matrizPontosExtras(linhaPontosExtras, 6) = oSpiralCurve.SpiralIn.Delta
+                    matrizPontosExtras(linhaPontosExtras, 7) = oSpiralCurve.SpiralIn.TotalX
+                    matrizPontosExtras(linhaPontosExtras, 8) = oSpiralCurve.SpiralIn.TotalY
+                    matrizPontosExtras(linhaPontosExtras, 9) = oSpiralCurve.SpiralIn.LongTangent
+                    matrizPontosExtras(linhaPontosExtras, 10) = oSpiralCurve.SpiralIn.ShortTangent
 
-                    matrizPontosExtras(linhaPontosExtras, 0) = oEE.ArcOut.StartDirection
-                    matrizPontosExtras(linhaPontosExtras, 1) = oEE.ArcOut.EndDirection
-                    matrizPontosExtras(linhaPontosExtras, 4) = oEE.ArcOut.Radius
-                    matrizPontosExtras(linhaPontosExtras, 12) = oEE.ArcOut.Delta
-                    matrizPontosExtras(linhaPontosExtras, 13) = oEE.ArcOut.ExternalTangent
-                    matrizPontosExtras(linhaPontosExtras, 14) = oEE.ArcOut.Length
-                    matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(oEE.ArcOut.DeflectedAngle)
+                    matrizPontosExtras(linhaPontosExtras, 0) = oSpiralCurve.ArcOut.StartDirection
+                    matrizPontosExtras(linhaPontosExtras, 1) = oSpiralCurve.ArcOut.EndDirection
+                    matrizPontosExtras(linhaPontosExtras, 4) = oSpiralCurve.ArcOut.Radius
+                    matrizPontosExtras(linhaPontosExtras, 12) = oSpiralCurve.ArcOut.Delta
+                    matrizPontosExtras(linhaPontosExtras, 13) = oSpiralCurve.ArcOut.ExternalTangent
+                    matrizPontosExtras(linhaPontosExtras, 14) = oSpiralCurve.ArcOut.Length
+                    matrizPontosExtras(linhaPontosExtras, 23) = FormatDirSettings2(oSpiralCurve.ArcOut.DeflectedAngle)
                     linhaPontosExtras = linhaPontosExtras + 1
 
                 ' The outgoing spiral is stored in the incoming-spiral columns 2–10. It prints in
@@ -1382,7 +1382,7 @@ Public Module DataExtractorAlinhamentoHorizontal
             End Select
         Next
 
-        Dim totalEstacao10 As String
+        Dim valorTs As String
         ReDim matrizFinalPE(pAlignStations.Count, 15)
         ReDim matrizFinalPERowSpan(pAlignStations.Count, 15)
         linhaFinalPE = 0
@@ -1415,9 +1415,9 @@ Public Module DataExtractorAlinhamentoHorizontal
                     ' exceeds the first term, the square root of the negative number gives NaN.
                     PI = Math.Pow(xa - xb, 2) - (Math.Pow(ya, 2))
                     P = Math.Pow(PI, 0.5)
-                    totalEstacao10 = Convert.ToDouble(P)
+                    valorTs = P
                 Else
-                    totalEstacao10 = ""
+                    valorTs = ""
                 End If
 
                 If matrizPontosExtras(i, 5) <> Nothing Then
@@ -1458,8 +1458,8 @@ Public Module DataExtractorAlinhamentoHorizontal
                     matrizFinalPE(linhaFinalPE, 7) = ""
                 End If
 
-                If totalEstacao10 <> "" Then
-                    matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(totalEstacao10)
+                If valorTs <> "" Then
+                    matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(valorTs)
                 Else
                     matrizFinalPE(linhaFinalPE, 8) = ""
                 End If
@@ -1476,9 +1476,9 @@ Public Module DataExtractorAlinhamentoHorizontal
                     xb = matrizPontosExtras(i, 21)
                     PI = Math.Pow(xa - xb, 2) - (Math.Pow(ya, 2))
                     P = Math.Pow(PI, 0.5)
-                    totalEstacao10 = Convert.ToDouble(P)
+                    valorTs = P
                 Else
-                    totalEstacao10 = ""
+                    valorTs = ""
                 End If
 
 
@@ -1517,8 +1517,8 @@ Public Module DataExtractorAlinhamentoHorizontal
                 Else
                     matrizFinalPE(linhaFinalPE, 7) = ""
                 End If
-                If totalEstacao10 <> "" Then
-                    matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(totalEstacao10)
+                If valorTs <> "" Then
+                    matrizFinalPE(linhaFinalPE, 8) = Convert.ToDouble(valorTs)
                 Else
                     matrizFinalPE(linhaFinalPE, 8) = ""
                 End If

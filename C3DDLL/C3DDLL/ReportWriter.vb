@@ -464,8 +464,8 @@ Namespace C3DDLL
                 lastrow = lastrow + 2
 
                 ' Inserir conteudo da tabela   
-                Dim hh, jw As Integer
-                jw = 0
+                Dim hh, extraRows As Integer
+                extraRows = 0
 
                 hh = -1
                 With xlWorkSheet
@@ -479,14 +479,14 @@ Namespace C3DDLL
 
                             If IsNothing(DataExtractorAlinhamentoVertical.matrizDadosFinaisRowSpan(i, j)) Then DataExtractorAlinhamentoVertical.matrizDadosFinaisRowSpan(i, j) = 0
 
-                            jw = DataExtractorAlinhamentoVertical.matrizDadosFinaisRowSpan(i, j)
-                            If jw > 0 Then jw = jw - 1
+                            extraRows = DataExtractorAlinhamentoVertical.matrizDadosFinaisRowSpan(i, j)
+                            If extraRows > 0 Then extraRows = extraRows - 1
 
                             ' A row span of n merges n cells downward from the current row. For
                             ' example, a span of 3 at row 20 merges rows 20 to 22. A span of 0 or
                             ' 1 leaves a single cell.
-                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + jw, j + 1))
-                            If jw > 0 Then targObj.Merge
+                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + extraRows, j + 1))
+                            If extraRows > 0 Then targObj.Merge
 
 
                             targObj.FormulaR1C1 = DataExtractorAlinhamentoVertical.matrizDadosFinais(i, j)
@@ -731,8 +731,8 @@ Namespace C3DDLL
                 lastrow = lastrow + 2
 
                 ' Inserir conteudo da tabela   
-                Dim hh, jw As Integer
-                jw = 0
+                Dim hh, extraRows As Integer
+                extraRows = 0
 
                 hh = -1
                 With xlWorkSheet
@@ -744,11 +744,11 @@ Namespace C3DDLL
 
                             If IsNothing(DataExtractorAlinhamentoHorizontal.dadosfinaisRowSpan(i, j)) Then DataExtractorAlinhamentoHorizontal.dadosfinaisRowSpan(i, j) = 0
 
-                            jw = DataExtractorAlinhamentoHorizontal.dadosfinaisRowSpan(i, j)
-                            If jw > 0 Then jw = jw - 1
+                            extraRows = DataExtractorAlinhamentoHorizontal.dadosfinaisRowSpan(i, j)
+                            If extraRows > 0 Then extraRows = extraRows - 1
 
-                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + jw, j + 1))
-                            If jw > 0 Then targObj.Merge
+                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + extraRows, j + 1))
+                            If extraRows > 0 Then targObj.Merge
 
 
                             targObj.FormulaR1C1 = DataExtractorAlinhamentoHorizontal.dadosfinais(i, j)
@@ -902,8 +902,8 @@ Namespace C3DDLL
 
 
                 ' Inserir conteudo da tabela   
-                Dim hh, jw As Integer
-                jw = 0
+                Dim hh, extraRows As Integer
+                extraRows = 0
                 hh = -1
                 With xlWorkSheet
                     ' The row count is read after the extraction call above. The same linhaFinal
@@ -916,11 +916,11 @@ Namespace C3DDLL
 
                             If IsNothing(DataExtractorAlinhamentoHorizontal.matrizFinalPERowSpan(i, j)) Then DataExtractorAlinhamentoHorizontal.matrizFinalPERowSpan(i, j) = 0
 
-                            jw = DataExtractorAlinhamentoHorizontal.matrizFinalPERowSpan(i, j)
-                            If jw > 0 Then jw = jw - 1
+                            extraRows = DataExtractorAlinhamentoHorizontal.matrizFinalPERowSpan(i, j)
+                            If extraRows > 0 Then extraRows = extraRows - 1
 
-                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + jw, j + 1))
-                            If jw > 0 Then targObj.Merge
+                            Dim targObj = .Range(.Cells(lastrow + i, j + 1), .Cells(lastrow + i + extraRows, j + 1))
+                            If extraRows > 0 Then targObj.Merge
 
 
                             targObj.FormulaR1C1 = DataExtractorAlinhamentoHorizontal.matrizFinalPE(i, j)
@@ -1082,12 +1082,12 @@ Namespace C3DDLL
 
         ''' <summary>
         ''' Writes one point's entries (code, offset, elevation, slope), or an end's (cut or fill,
-        ''' distance, slope), down column controle2 of the block starting at minhaLinha.
+        ''' distance, slope), down column coluna of the block starting at minhaLinha.
         ''' </summary>
-        Private Sub WriteOneTableRow(ByVal arrData As Object, ByVal controle2 As Integer)
+        Private Sub WriteOneTableRow(ByVal arrData As Object, ByVal coluna As Integer)
             Dim i As Integer
             For i = 0 To UBound(arrData)
-                matrizExcel(minhaLinha + i, controle2, 0) = arrData(i)
+                matrizExcel(minhaLinha + i, coluna, 0) = arrData(i)
             Next
         End Sub
 
@@ -1095,15 +1095,15 @@ Namespace C3DDLL
         ''' <summary>
         ''' Writes the station row at minhaLinha, tagged "C" (the "Estaca:" label) and "D" (estaca
         ''' in column 2), then starts the block on the next row, tagged "B", with arrData's
-        ''' captions down column controle2.
+        ''' captions down column coluna.
         ''' </summary>
-        Private Sub WriteOneTableRow2(ByVal arrData As Object, ByVal controle2 As Integer, ByVal estaca As String)
+        Private Sub WriteOneTableRow2(ByVal arrData As Object, ByVal coluna As Integer, ByVal estaca As String)
             matrizExcel(minhaLinha, 1, 1) = "C"
             matrizExcel(minhaLinha, 2, 0) = estaca
             matrizExcel(minhaLinha, 2, 1) = "D"
             minhaLinha = minhaLinha + 1
             matrizExcel(minhaLinha, 0, 1) = "B"
-            WriteOneTableRow(arrData, controle2)
+            WriteOneTableRow(arrData, coluna)
         End Sub
 
         Private Sub preencheCells(ByRef xlWorkSheet As Microsoft.Office.Interop.Excel.Worksheet, ByRef lin As Long, ByRef col As Integer, ByVal desloc As Integer)
@@ -1179,7 +1179,7 @@ Namespace C3DDLL
         Private Sub preencheExcel(ByRef xlWorkSheet As Microsoft.Office.Interop.Excel.Worksheet)
 
             Dim j As Long = 0
-            Dim i1 As Integer = 0
+            Dim desloc As Integer = 0
             Dim i As Integer
             Dim rang As Microsoft.Office.Interop.Excel.Range
 
@@ -1195,9 +1195,9 @@ Namespace C3DDLL
                     If matrizExcel(j, i, 0) = "EIXO" Then
                         ' The shift moves the "EIXO" column to matrizExcelLastCol1 + 1. For
                         ' example, with matrizExcelLastCol1 = 6 and "EIXO" in column 4, the shift
-                        ' is 3 and column 4 is written to column 7. If a row has no "EIXO", i1
+                        ' is 3 and column 4 is written to column 7. If a row has no "EIXO", desloc
                         ' keeps the previous row's shift, or 0 before the first match.
-                        i1 = matrizExcelLastCol1 - i + 1
+                        desloc = matrizExcelLastCol1 - i + 1
                         Exit For
                     End If
                 Next
@@ -1205,11 +1205,11 @@ Namespace C3DDLL
                 ' Within each row, the left block is written from its last column back to column
                 ' 1, and then the right block is written left to right.
                 For i = matrizExcelLastCol1 To 1 Step -1
-                    preencheCells(xlWorkSheet, j, i, i1)
+                    preencheCells(xlWorkSheet, j, i, desloc)
                 Next
 
                 For i = matrizExcelLastCol1 + 1 To matrizExcelLastCol2
-                    preencheCells(xlWorkSheet, j, i, i1)
+                    preencheCells(xlWorkSheet, j, i, desloc)
                 Next
 
             Next
