@@ -32,7 +32,7 @@ Namespace C3DDLL
 
 ''' <summary>
 ''' The results live in module-level arrays, so each call replaces the previous report. matrizDados
-''' must be filled before montaDadosFinaisALTERADO reads it.
+''' must be filled before montaDadosFinais reads it.
 ''' </summary>
 Public Module DataExtractorAlinhamentoVertical
 
@@ -130,7 +130,7 @@ Public Module DataExtractorAlinhamentoVertical
                     oPVI = Nothing
                     ' If this PVI has no curve, the assignment fails and On Error Resume Next
                     ' skips it. oPVI then stays Nothing and columns 2 to 9 stay empty.
-                    ' montaDadosFinaisALTERADO relies on this, using column 2 to tell curve rows
+                    ' montaDadosFinais relies on this, using column 2 to tell curve rows
                     ' from plain PVIs.
                     oPVI = oProfPVI
                     If oPVI IsNot Nothing Then
@@ -164,12 +164,12 @@ Public Module DataExtractorAlinhamentoVertical
 
         ' ** Aqui coloco as informações minhas na Matriz que vai para a Tabela
 
-        montaDadosFinaisALTERADO(oProfile, stationStart, stationEnd)
+        montaDadosFinais(oProfile, stationStart, stationEnd)
 
         Return True
     End Function
 
-    Public Function montaDadosFinaisALTERADO(ByVal oProfile As AeccProfile, ByVal stationStart As Double, ByVal stationEnd As Double) As Boolean
+    Public Function montaDadosFinais(ByVal oProfile As AeccProfile, ByVal stationStart As Double, ByVal stationEnd As Double) As Boolean
         Dim auxtexto As String
         Dim cM As Double
         Dim fator1 As Double
