@@ -633,7 +633,7 @@ Public Module DataExtractorVerticalPorEstaca
 
     End Sub
 
-    Public Sub montaDadosFinais11111(oProfile As Land.AeccProfile, stationStart As Double, stationEnd As Double)
+    Public Sub montaDadosFinaisAntigo(oProfile As Land.AeccProfile, stationStart As Double, stationEnd As Double)
 
         Dim flagPT As String
         Dim aux As Integer
