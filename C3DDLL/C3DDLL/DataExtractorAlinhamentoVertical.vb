@@ -64,7 +64,7 @@ Public Module DataExtractorAlinhamentoVertical
     Public Const nPVTStationIndex As Integer = 3
     Public Const nPVTElevationIndex As Integer = 4
     Public Const nHighStationIndex As Integer = 5
-    Public Const nHightElevation As Integer = 6
+    Public Const nHighElevation As Integer = 6
     Public Const nLowStationIndex As Integer = 7
     Public Const nLowElevation As Integer = 8
     Public Const nGradeInIndex As Integer = 9
