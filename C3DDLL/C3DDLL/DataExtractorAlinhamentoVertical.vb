@@ -114,7 +114,7 @@ Public Module DataExtractorAlinhamentoVertical
                 aux = Util.pegaInteiro(oProfPVI.Station)
 
                 'Condição e loop para colocar somente os dados(PVI/Curvas) da exibição do comando
-                If Util.pegaInteiro(oProfPVI.Station) >= stationStart And Util.pegaInteiro(oProfPVI.Station) <= stationEnd Or Format(CType(oProfPVI.Station, Double), "0.") >= stationStart And Format(CType(oProfPVI.Station, Double), "0.") <= stationEnd Then
+                If Util.pegaInteiro(oProfPVI.Station) >= stationStart And Util.pegaInteiro(oProfPVI.Station) <= stationEnd Or Format(oProfPVI.Station, "0.") >= stationStart And Format(oProfPVI.Station, "0.") <= stationEnd Then
 
                     With oProfPVI
                         ' Coloco as informações de todos os PVIs na Matriz de Informarções 
@@ -258,22 +258,22 @@ Public Module DataExtractorAlinhamentoVertical
 
                 ' Como fica a Ultima linha? No PI ou no PCV? Aqui faco esse controle
                 If control = 2 Then
-                    matrizDadosFinais(linhaDadosFinais, 4) = CDbl(cSf)
+                    matrizDadosFinais(linhaDadosFinais, 4) = cSf
                     matrizDadosFinaisRowSpan(linhaDadosFinais, 4) = 2
                     control = 3
                 Else
-                    matrizDadosFinais(linhaDadosFinais - 1, 4) = CDbl(cSf)
+                    matrizDadosFinais(linhaDadosFinais - 1, 4) = cSf
                     matrizDadosFinaisRowSpan(linhaDadosFinais - 1, 4) = 3
                 End If
 
 
-                matrizDadosFinais(linhaDadosFinais, 5) = CDbl(fator1)
+                matrizDadosFinais(linhaDadosFinais, 5) = fator1
                 matrizDadosFinaisRowSpan(linhaDadosFinais, 5) = 3
 
-                matrizDadosFinais(linhaDadosFinais, 6) = CDbl(fator2)
+                matrizDadosFinais(linhaDadosFinais, 6) = fator2
                 matrizDadosFinaisRowSpan(linhaDadosFinais, 6) = 3
 
-                matrizDadosFinais(linhaDadosFinais, 7) = CDbl(cM)
+                matrizDadosFinais(linhaDadosFinais, 7) = cM
                 matrizDadosFinaisRowSpan(linhaDadosFinais, 7) = 3
 
                 matrizDadosFinais(linhaDadosFinais, 8) = CDbl(hf)
@@ -317,16 +317,16 @@ Public Module DataExtractorAlinhamentoVertical
 
                     'So tem uma linha de curva na PI1 e na PI no sei quantas
                     'passa na PI2
-                    matrizDadosFinais(linhaDadosFinais - 1, 4) = CDbl(cSf)
+                    matrizDadosFinais(linhaDadosFinais - 1, 4) = cSf
                     matrizDadosFinaisRowSpan(linhaDadosFinais - 1, 4) = 2
                 ElseIf matrizDados(index - 1, 2) <> Nothing Then
                     'Neste caso a variavel - 2 é pois para pode alterar o valor
                     'de 1 para 2 pois se não esta na ultima linha...
-                    matrizDadosFinais(linhaDadosFinais - 1, 4) = CDbl(cSf)
+                    matrizDadosFinais(linhaDadosFinais - 1, 4) = cSf
                     matrizDadosFinaisRowSpan(linhaDadosFinais - 1, 4) = 2
 
                 Else
-                    matrizDadosFinais(linhaDadosFinais, 4) = CDbl(cSf)
+                    matrizDadosFinais(linhaDadosFinais, 4) = cSf
                 End If
 
 
@@ -365,10 +365,10 @@ Public Module DataExtractorAlinhamentoVertical
 
         ' After a curve, the closing grade sits on the PTV row and spans into the Final row.
         If matrizDados(index - 1, 2) <> Nothing Then
-            matrizDadosFinais(linhaDadosFinais - 1, 4) = CDbl(cSr)
+            matrizDadosFinais(linhaDadosFinais - 1, 4) = cSr
             matrizDadosFinaisRowSpan(linhaDadosFinais - 1, 4) = 2
         Else
-            matrizDadosFinais(linhaDadosFinais, 4) = CDbl(cSr)
+            matrizDadosFinais(linhaDadosFinais, 4) = cSr
             ' With only two PVIs in range, the grade moves to the "Inicial" row and spans both
             ' rows.
             If linhaDados = 2 Then
