@@ -236,9 +236,9 @@ Public Module DataExtractorHorizontalPorEstaca
                 g_reResult = oAlignment.PointLocationEx(dcma, 0.0, 0.0, g_East3, g_North3, g_dev)
                 ' A station whose location cannot be computed is skipped with no row.
                 If g_reResult = AeccAlignmentReturnValue.aeccOK Then
-                    matrizTodosPontos(linhaTodosPontos, 0) = CDbl(dcma)
-                    matrizTodosPontos(linhaTodosPontos, 1) = CDbl(g_North3)
-                    matrizTodosPontos(linhaTodosPontos, 2) = CDbl(g_East3)
+                    matrizTodosPontos(linhaTodosPontos, 0) = dcma
+                    matrizTodosPontos(linhaTodosPontos, 1) = g_North3
+                    matrizTodosPontos(linhaTodosPontos, 2) = g_East3
                     ' An empty label marks a plain interval station, as opposed to a geometry
                     ' point.
                     matrizTodosPontos(linhaTodosPontos, 3) = ""
@@ -402,7 +402,7 @@ Public Module DataExtractorHorizontalPorEstaca
                         ' Both stations are rounded to 3 decimals before comparing, so 100.0004
                         ' and 100.0001 count as equal, and floating noise does not move the PC
                         ' label.
-                        If CDbl(Format(Convert.ToDouble(inicioAlinhamentoEstaca), "0.000")) < CDbl(Format(Convert.ToDouble(matrizTodosPontos(0, 0)), "0.000")) Then
+                        If CDbl(Format(inicioAlinhamentoEstaca, "0.000")) < CDbl(Format(Convert.ToDouble(matrizTodosPontos(0, 0)), "0.000")) Then
                             inicioAlinhamentoInsere = "PC"
                         Else
                             matrizTodosPontos(0, 3) = "PC"
@@ -589,7 +589,7 @@ Public Module DataExtractorHorizontalPorEstaca
         ' The alignment start row is written only when it lies before the first sorted point,
         ' compared at 3 decimals so a start that coincides with a point is not duplicated. Its
         ' label is inicioAlinhamentoInsere, which is "PC" only when a PT came first.
-        If CDbl(Format(Convert.ToDouble(inicioAlinhamentoEstaca), "0.000")) < CDbl(Format(CDbl(matrizTodosPontos(0, 0)), "0.000")) Then
+        If CDbl(Format(inicioAlinhamentoEstaca, "0.000")) < CDbl(Format(CDbl(matrizTodosPontos(0, 0)), "0.000")) Then
             ' Every row's station text goes through the same rplDe to rplPara replacement, so all
             ' rows read alike.
             matrizDadosFinais(0, 0) = Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(inicioAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) + " " + inicioAlinhamentoInsere
@@ -661,7 +661,7 @@ Public Module DataExtractorHorizontalPorEstaca
         ' The end row is appended after the last written row, labelled with the closing point
         ' found above, unless the last sorted point (row e - 1) is the end itself, compared at 3
         ' decimals as the start row is.
-        If e = 0 OrElse CDbl(Format(Convert.ToDouble(fimAlinhamentoEstaca), "0.000")) > CDbl(Format(CDbl(matrizTodosPontos(e - 1, 0)), "0.000")) Then
+        If e = 0 OrElse CDbl(Format(fimAlinhamentoEstaca, "0.000")) > CDbl(Format(CDbl(matrizTodosPontos(e - 1, 0)), "0.000")) Then
             matrizDadosFinais(a, 0) = Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, Val(fimAlinhamentoEstaca)).Replace(DLLC3DDLLCommands.rplDe, DLLC3DDLLCommands.rplPara) + " " + tipoCurva2
             matrizDadosFinais(a, 1) = Convert.ToDouble(fimAlinhamentoNorte)
             matrizDadosFinais(a, 2) = Convert.ToDouble(fimAlinhamentoEste)
