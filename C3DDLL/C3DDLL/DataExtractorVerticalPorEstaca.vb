@@ -211,7 +211,7 @@ Public Module DataExtractorVerticalPorEstaca
             bpassou = False
             ' Setting i to lCt2 ends the For loop after the first match.
             For i = 0 To lCt2
-                If profileDataArr(i)(0) = station Then
+                If profileDataArr(i)(nStationIndex) = station Then
                     bpassou = True
                     i = lCt2
                 End If
@@ -223,10 +223,10 @@ Public Module DataExtractorVerticalPorEstaca
                 matrizTodosPontos(linhaTodosPontos, 1) = oProfile.ElevationAt(station)
                 linhaTodosPontos = linhaTodosPontos + 1
 
-                valoresAlinha(0) = station
-                valoresAlinha(1) = oProfile.ElevationAt(station)
-                valoresAlinha(2) = 0.0
-                valoresAlinha(3) = Nothing
+                valoresAlinha(nStationIndex) = station
+                valoresAlinha(nElevationIndex) = oProfile.ElevationAt(station)
+                valoresAlinha(nGradeIndex) = 0.0
+                valoresAlinha(nLocIndex) = Nothing
 
                 profileDataArr(lCt) = valoresAlinha
                 lCt = lCt + 1
