@@ -199,7 +199,7 @@ Public Class frmAlinhamentoHorizontal
             hHelpWnd = 0
             sTopic = General.getReportsHelpFile()
 
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hHelpWnd, sTopic, &HF, &H169E)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hHelpWnd, sTopic, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch objUserBreak As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(objUserBreak.Message)

@@ -208,7 +208,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             hParent = 0
             Dim cHelpfile As String
             cHelpfile = General.getReportsHelpFile()
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hParent&, cHelpfile, 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hParent&, cHelpfile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try

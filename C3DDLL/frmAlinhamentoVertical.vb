@@ -204,7 +204,7 @@ Public Class frmAlinhamentoVertical
         Try
             Nothing_Renamed = 0
             HelpFile = getReportsHelpFile()
-            ReportsHH_hWnd = ReportsHtmlHelp(Nothing_Renamed, HelpFile, &HF, &H16A0)
+            ReportsHH_hWnd = ReportsHtmlHelp(Nothing_Renamed, HelpFile, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try

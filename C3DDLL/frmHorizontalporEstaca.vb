@@ -231,7 +231,7 @@ Public Class frmHorizontalporEstaca
             Z = 0
             tempString = getReportsHelpFile()
 
-            ReportsHH_hWnd = ReportsHtmlHelp(Z, tempString, 15, 5790)          'HH_HELP_CONTEXT
+            ReportsHH_hWnd = ReportsHtmlHelp(Z, tempString, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch ExceptionErr As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ExceptionErr.Message)

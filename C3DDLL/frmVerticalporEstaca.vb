@@ -250,7 +250,7 @@ Public Class frmVerticalporEstaca
 
             Dim sFileName As String
             sFileName = General.getReportsHelpFile()
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hwnd, sFileName, 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hwnd, sFileName, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch ex As AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
