@@ -198,13 +198,13 @@ Public Class frmAlinhamentoVertical
     End Function
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
-        Dim Nothing_Renamed As Long
+        Dim hParent As Long
         Dim HelpFile As String
 
         Try
-            Nothing_Renamed = 0
+            hParent = 0
             HelpFile = getReportsHelpFile()
-            ReportsHH_hWnd = ReportsHtmlHelp(Nothing_Renamed, HelpFile, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
+            ReportsHH_hWnd = ReportsHtmlHelp(hParent, HelpFile, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try

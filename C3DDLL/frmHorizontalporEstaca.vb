@@ -226,12 +226,12 @@ Public Class frmHorizontalporEstaca
         Try
 
             Dim tempString As String
-            Dim Z As Long
+            Dim hParent As Long
 
-            Z = 0
+            hParent = 0
             tempString = getReportsHelpFile()
 
-            ReportsHH_hWnd = ReportsHtmlHelp(Z, tempString, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
+            ReportsHH_hWnd = ReportsHtmlHelp(hParent, tempString, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch ExceptionErr As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ExceptionErr.Message)
