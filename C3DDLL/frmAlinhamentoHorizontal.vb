@@ -274,7 +274,7 @@ Public Class frmAlinhamentoHorizontal
 
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         ' Only allows the input can be a number or '.',because for station data
 
         If e.KeyChar <> ControlChars.Back Then
@@ -360,7 +360,7 @@ Public Class frmAlinhamentoHorizontal
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             Dim i, lItemCnt As Integer
             Dim oListItem As ListViewItem
@@ -491,7 +491,7 @@ Public Class frmAlinhamentoHorizontal
     End Sub
 
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Dim fileSelection As SaveFileDialog
         Dim result As System.Windows.Forms.DialogResult
         Const szDefaultExt As String = "xls"

@@ -273,7 +273,7 @@ Public Class frmAlinhamentoHorizontalComplementar
     End Sub
 
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         ' test for numeric or allowable edit key
         If (e.KeyChar = Chr(Keys.Back) = False) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
             Beep()
@@ -346,7 +346,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             Dim msg As String
             ' The dongle is checked again at execution, not only when the form loads.
@@ -463,7 +463,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         g_oAlignment = g_alignArr(ListView.SelectedItems(0).Index)
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             Dim saveDlg As New SaveFileDialog
             With saveDlg

@@ -285,7 +285,7 @@ Public Class frmAlinhamentoVertical
 
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         Try
             If Not ((e.KeyChar = Chr(Keys.Back)) Or _
                e.KeyChar >= "0" And e.KeyChar <= "9" Or _
@@ -378,7 +378,7 @@ Public Class frmAlinhamentoVertical
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Dim oItem As ListViewItem
         Dim RetVal As String
         Dim Prog As Long
@@ -512,7 +512,7 @@ Public Class frmAlinhamentoVertical
         g_EndStation = valorEstacaV(EndStaEdit.Text, g_oProfile)
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Dim oSaveFileDialog As New SaveFileDialog
         Dim RetVal As DialogResult
         '

@@ -129,7 +129,7 @@ Public Class frmHorizontalporEstaca
         nNewSize = DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless.Count
 
         ' g_alignArr is filled in the same order as the list rows (siteless alignments first, then
-        ' each site's alignments), so a row's Index is also its slot here. ExecuteButton_Click1
+        ' each site's alignments), so a row's Index is also its slot here. ExecuteButton_Click
         ' and ListView_SelectedIndexChanged both rely on that. ReDim gives an upper bound, so
         ' there is always one spare slot: 2 siteless plus 3 site alignments end with bound 5, six
         ' slots, five used.
@@ -303,7 +303,7 @@ Public Class frmHorizontalporEstaca
         End Try
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         Try
             If Not (e.KeyChar = ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And Not (e.KeyChar = "."c) And Not (e.KeyChar = "+") And Not (e.KeyChar = "-") Then
                 Beep()
@@ -388,7 +388,7 @@ Public Class frmHorizontalporEstaca
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             Dim HardLockStr As String
             ' The key is checked again before writing, not only when the form loads.
@@ -511,7 +511,7 @@ Public Class frmHorizontalporEstaca
         g_oAlignment = g_alignArr(ListView.SelectedItems(0).Index)
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Dim fileDialog As System.Windows.Forms.SaveFileDialog
         Dim Status As Long
 

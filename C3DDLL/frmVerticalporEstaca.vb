@@ -327,7 +327,7 @@ Public Class frmVerticalporEstaca
                 Exit Sub
             End If
 
-            ' Writes the edited end station back into the end column. ExecuteButton_Click1 reads
+            ' Writes the edited end station back into the end column. ExecuteButton_Click reads
             ' the range from that column, not from the edit box.
             selectedPoint.SubItems.Item(4).Text = EndStaEdit.Text
 
@@ -336,7 +336,7 @@ Public Class frmVerticalporEstaca
         End Try
 
     End Sub
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
 
         Try
             ' Do not allow anything other than 0 - 9 and +(only once) in the Profile StartStaEdit
@@ -440,7 +440,7 @@ Public Class frmVerticalporEstaca
         End Try
 
     End Sub
-    Private Sub ExecuteButton_Click1(ByVal sender As Object, ByVal e As EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExecuteButton.Click
         Dim count As Integer
         Dim lvwItem As Windows.Forms.ListViewItem
         Dim lastPointSta As String
@@ -582,7 +582,7 @@ Public Class frmVerticalporEstaca
         g_EndStation = valorEstacaV(EndStaEdit.Text, g_oProfile)
 
     End Sub
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             ' Get the file name ' 
             Dim dlgFileDlg As System.Windows.Forms.SaveFileDialog
