@@ -21,7 +21,7 @@ Public Class frmAlinhamentoHorizontal
     Const nLastIndex As Integer = 4
     Dim g_alignArr() As Object
     Dim sCaptionArr() As String
-    Private Sub frmHorizontalporEstaca_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmAlinhamentoHorizontal_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Try
             ' Clears the shared references. Cancel also runs this through Close, so they are
             ' cleared twice.
