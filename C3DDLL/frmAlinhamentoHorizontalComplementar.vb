@@ -379,11 +379,11 @@ Public Class frmAlinhamentoHorizontalComplementar
                 End If
             Next
             'defines the increment for the progress bar
-            Dim incProgresssBar As Single
+            Dim incProgressBar As Single
 
             ' The header step takes the bar to 10, and the remaining 90 is split over the checked
             ' rows. For example, 3 checked rows give 30 each.
-            incProgresssBar = 90 / nRecords
+            incProgressBar = 90 / nRecords
 
             ' enable the progress bar/lable and make visible
             progressBarLabel.Enabled = False
@@ -428,10 +428,10 @@ Public Class frmAlinhamentoHorizontalComplementar
                             Exit Sub
                         End If
                         ' Clamped because setting ProgressBar.Value above Maximum throws.
-                        If ProgressBar.Value + incProgresssBar > 100 Then
+                        If ProgressBar.Value + incProgressBar > 100 Then
                             ProgressBar.Value = 100
                         Else
-                            ProgressBar.Value = ProgressBar.Value + incProgresssBar
+                            ProgressBar.Value = ProgressBar.Value + incProgressBar
                         End If
                     End If 'alignment is not nothing
 
