@@ -254,9 +254,8 @@ Public Class frmAlinhamentoHorizontalComplementar
             End If
             ' The start check in StartStaEdit_LostFocus compares against this value.
             g_EndStation = stationVal
-            Dim srtStaInicial As String = Util.formataEstacaExibeAlinhHorizontal(g_oAlignment, stationVal)
 
-            EndStaEdit.Text = srtStaInicial
+            EndStaEdit.Text = Util.formataEstacaExibeAlinhHorizontal(g_oAlignment, stationVal)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
@@ -306,9 +305,8 @@ Public Class frmAlinhamentoHorizontalComplementar
 
             End If
             g_StartStation = stationVal
-            Dim srtStaInicial As String = Util.formataEstacaExibeAlinhHorizontal(g_oAlignment, stationVal)
 
-            StartStaEdit.Text = srtStaInicial
+            StartStaEdit.Text = Util.formataEstacaExibeAlinhHorizontal(g_oAlignment, stationVal)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
