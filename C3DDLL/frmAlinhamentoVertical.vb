@@ -382,8 +382,6 @@ Public Class frmAlinhamentoVertical
         Dim oItem As ListViewItem
         Dim RetVal As String
         Dim Prog As Long
-        Dim staInc As String
-        Dim staEnd As String
         Dim estIni, estFin As Double
         Dim oProfile As AeccProfile
 
@@ -450,11 +448,9 @@ Public Class frmAlinhamentoVertical
                             ' SubItems(3) and (4) hold the start and end stations because
                             ' SubItems(0) is the item's own text under the check column. These
                             ' texts include any edits copied in by the TextChanged handlers.
-                            staInc = valorEstacaV(oItem.SubItems(3).Text, oProfile)
-                            estIni = CDbl(staInc)
+                            estIni = CDbl(valorEstacaV(oItem.SubItems(3).Text, oProfile))
 
-                            staEnd = valorEstacaV(oItem.SubItems(4).Text, oProfile)
-                            estFin = CDbl(staEnd)
+                            estFin = CDbl(valorEstacaV(oItem.SubItems(4).Text, oProfile))
 
                             retAppend = ReportWriter.AppendReportAlinhamentoVertical(oProfile, _
                                                                             estIni, _
