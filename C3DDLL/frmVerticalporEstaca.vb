@@ -443,8 +443,6 @@ Public Class frmVerticalporEstaca
     Private Sub ExecuteButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExecuteButton.Click
         Dim count As Integer
         Dim lvwItem As Windows.Forms.ListViewItem
-        Dim lastPointSta As String
-        Dim firstPointsta As String
         Dim errMsg As String
         Dim startPtSta As Double
         Dim endPtSta As Double
@@ -521,11 +519,9 @@ Public Class frmVerticalporEstaca
                     ' profiles, so any slot past the last listed profile stays Nothing.
                     oProfile = g_profileArr(lvwItem.Index)
                     If Not oProfile Is Nothing Then
-                        firstPointsta = valorEstacaV(lvwItem.SubItems.Item(nStationStartIndex).Text, oProfile)
-                        startPtSta = firstPointsta
+                        startPtSta = valorEstacaV(lvwItem.SubItems.Item(nStationStartIndex).Text, oProfile)
 
-                        lastPointSta = valorEstacaV(lvwItem.SubItems.Item(nStationEndIndex).Text, oProfile)
-                        endPtSta = lastPointSta
+                        endPtSta = valorEstacaV(lvwItem.SubItems.Item(nStationEndIndex).Text, oProfile)
 
                         momenteToReturn = ReportWriter.AppendReportVerticalPorEstaca(oProfile, startPtSta, endPtSta, g_reportFileName, lastPointRow)
 
