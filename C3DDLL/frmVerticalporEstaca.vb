@@ -453,7 +453,7 @@ Public Class frmVerticalporEstaca
         Dim progressNumber As Single
         Dim i As Integer
 
-        Dim momenteToReturn As String
+        Dim retAppend As String
 
         Try
             ' Checked again because the dialog can stay open for some time between load and run.
@@ -523,14 +523,14 @@ Public Class frmVerticalporEstaca
 
                         endPtSta = valorEstacaV(lvwItem.SubItems.Item(nStationEndIndex).Text, oProfile)
 
-                        momenteToReturn = ReportWriter.AppendReportVerticalPorEstaca(oProfile, startPtSta, endPtSta, g_reportFileName, lastPointRow)
+                        retAppend = ReportWriter.AppendReportVerticalPorEstaca(oProfile, startPtSta, endPtSta, g_reportFileName, lastPointRow)
 
                         ' A non-numeric return is an error message, and the report stops at that
                         ' profile.
-                        If IsNumeric(momenteToReturn) Then
-                            lastPointRow = Convert.ToInt32(momenteToReturn)
+                        If IsNumeric(retAppend) Then
+                            lastPointRow = Convert.ToInt32(retAppend)
                         Else
-                            MsgBox(momenteToReturn)
+                            MsgBox(retAppend)
                             Exit Sub
                         End If
 
