@@ -632,14 +632,14 @@ Public Class frmVerticalporEstaca
     ''' </summary>
     Private Function valorEstacaV(ByVal valor As String, ByVal oProfile As AECC.AeccProfile) As String
         Dim final As String = ""
-        Dim incremento As String = ""
+        Dim StaQuebra As String = ""
         Dim Letra As String
         Dim regra As Integer = oProfile.Alignment.StationIndexIncrement
         Dim Soma As Double
         Dim i As Integer
         Dim sjuntar As Boolean
         Dim qtos As Integer
-        Dim incremento2 As Integer
+        Dim posMais As Integer
 
 
         Letra = ""
@@ -649,7 +649,7 @@ Public Class frmVerticalporEstaca
             Letra = Mid(valor, i, 1)
             If Letra = "+" Then
                 sjuntar = True
-                incremento2 = i + 1
+                posMais = i + 1
                 ' Moving the loop counter past the end stops the scan at the first "+", so any
                 ' later "+" stays inside the remainder.
                 i = qtos + 1
@@ -660,11 +660,11 @@ Public Class frmVerticalporEstaca
             End If
         Next
         If sjuntar = True Then
-            incremento = Mid(valor, incremento2, qtos - incremento2 + 1)
+            StaQuebra = Mid(valor, posMais, qtos - posMais + 1)
         End If
         ' Val reads only the leading numeric part and always uses "." as the decimal separator,
         ' whatever the regional settings.
-        Soma = Val(final) * regra + (Val(incremento))
+        Soma = Val(final) * regra + (Val(StaQuebra))
         valorEstacaV = Soma
         Return valorEstacaV
     End Function
