@@ -132,7 +132,7 @@ Public Class frmVerticalporEstaca
             Dim sAlignName As String
             Dim sIncrement As String
 
-            count = count + CLng(oAlignment.Profiles.Count)
+            count = count + oAlignment.Profiles.Count
             ' Grows by every profile of the alignment, not just finished-ground ones, so cont can
             ' never pass the upper bound.
             ReDim Preserve g_profileArr(count)
@@ -172,7 +172,7 @@ Public Class frmVerticalporEstaca
 
         For Each oSite In DLLC3DDLLCommands.g_oAeccDb.Sites
             For Each oAlignment In oSite.Alignments
-                count = count + CLng(oAlignment.Profiles.Count)
+                count = count + oAlignment.Profiles.Count
                 ReDim Preserve g_profileArr(count)
                 For Each oProfile In oAlignment.Profiles
                     If oProfile.Type = AECC.AeccProfileType.aeccFinishedGround Then

@@ -37,7 +37,7 @@ Public Module General
         ' The versioned ProgID is fixed here, so this call fails unless that exact version is
         ' registered.
         Dim g_app As Autodesk.AECC.Interop.UiLand.AeccApplication = CType(g_oAcadApp1.GetInterfaceObject("AeccXUiLand.AeccApplication.10.4"), Autodesk.AECC.Interop.UiLand.AeccApplication)
-        Dim g_doc1 As Autodesk.AECC.Interop.UiLand.AeccDocument = CType(g_app.ActiveDocument, Autodesk.AECC.Interop.UiLand.AeccDocument)
+        Dim g_doc1 As Autodesk.AECC.Interop.UiLand.AeccDocument = g_app.ActiveDocument
         getAeccDb = g_doc1.Application.ActiveDocument.Database
     End Function
 
