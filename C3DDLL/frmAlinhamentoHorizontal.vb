@@ -21,7 +21,7 @@ Public Class frmAlinhamentoHorizontal
     Const nLastIndex As Integer = 4
     Dim g_alignArr() As Object
     Dim sCaptionArr() As String
-    Private Sub frmHorizontalporEstaca_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmAlinhamentoHorizontal_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Try
             ' Clears the shared references. Cancel also runs this through Close, so they are
             ' cleared twice.
@@ -199,7 +199,7 @@ Public Class frmAlinhamentoHorizontal
             hHelpWnd = 0
             sTopic = General.getReportsHelpFile()
 
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hHelpWnd, sTopic, &HF, &H169E)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hHelpWnd, sTopic, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch objUserBreak As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(objUserBreak.Message)
@@ -274,7 +274,7 @@ Public Class frmAlinhamentoHorizontal
 
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         ' Only allows the input can be a number or '.',because for station data
 
         If e.KeyChar <> ControlChars.Back Then
@@ -360,7 +360,7 @@ Public Class frmAlinhamentoHorizontal
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             Dim i, lItemCnt As Integer
             Dim oListItem As ListViewItem
@@ -491,7 +491,7 @@ Public Class frmAlinhamentoHorizontal
     End Sub
 
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Dim fileSelection As SaveFileDialog
         Dim result As System.Windows.Forms.DialogResult
         Const szDefaultExt As String = "xls"

@@ -208,7 +208,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             hParent = 0
             Dim cHelpfile As String
             cHelpfile = General.getReportsHelpFile()
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hParent&, cHelpfile, 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hParent&, cHelpfile, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
@@ -254,9 +254,8 @@ Public Class frmAlinhamentoHorizontalComplementar
             End If
             ' The start check in StartStaEdit_LostFocus compares against this value.
             g_EndStation = stationVal
-            Dim srtStaInicial As String = Util.formataEstacaExibeAlinhHorizontal(g_oAlignment, stationVal)
 
-            EndStaEdit.Text = srtStaInicial
+            EndStaEdit.Text = Util.formataEstacaExibeAlinhHorizontal(g_oAlignment, stationVal)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
@@ -273,7 +272,7 @@ Public Class frmAlinhamentoHorizontalComplementar
     End Sub
 
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         ' test for numeric or allowable edit key
         If (e.KeyChar = Chr(Keys.Back) = False) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
             Beep()
@@ -306,9 +305,8 @@ Public Class frmAlinhamentoHorizontalComplementar
 
             End If
             g_StartStation = stationVal
-            Dim srtStaInicial As String = Util.formataEstacaExibeAlinhHorizontal(g_oAlignment, stationVal)
 
-            StartStaEdit.Text = srtStaInicial
+            StartStaEdit.Text = Util.formataEstacaExibeAlinhHorizontal(g_oAlignment, stationVal)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
@@ -346,7 +344,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             Dim msg As String
             ' The dongle is checked again at execution, not only when the form loads.
@@ -379,11 +377,11 @@ Public Class frmAlinhamentoHorizontalComplementar
                 End If
             Next
             'defines the increment for the progress bar
-            Dim incProgresssBar As Single
+            Dim incProgressBar As Single
 
             ' The header step takes the bar to 10, and the remaining 90 is split over the checked
             ' rows. For example, 3 checked rows give 30 each.
-            incProgresssBar = 90 / nRecords
+            incProgressBar = 90 / nRecords
 
             ' enable the progress bar/lable and make visible
             progressBarLabel.Enabled = False
@@ -428,10 +426,10 @@ Public Class frmAlinhamentoHorizontalComplementar
                             Exit Sub
                         End If
                         ' Clamped because setting ProgressBar.Value above Maximum throws.
-                        If ProgressBar.Value + incProgresssBar > 100 Then
+                        If ProgressBar.Value + incProgressBar > 100 Then
                             ProgressBar.Value = 100
                         Else
-                            ProgressBar.Value = ProgressBar.Value + incProgresssBar
+                            ProgressBar.Value = ProgressBar.Value + incProgressBar
                         End If
                     End If 'alignment is not nothing
 
@@ -463,7 +461,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         g_oAlignment = g_alignArr(ListView.SelectedItems(0).Index)
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             Dim saveDlg As New SaveFileDialog
             With saveDlg

@@ -198,13 +198,13 @@ Public Class frmAlinhamentoVertical
     End Function
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
-        Dim Nothing_Renamed As Long
+        Dim hParent As Long
         Dim HelpFile As String
 
         Try
-            Nothing_Renamed = 0
+            hParent = 0
             HelpFile = getReportsHelpFile()
-            ReportsHH_hWnd = ReportsHtmlHelp(Nothing_Renamed, HelpFile, &HF, &H16A0)
+            ReportsHH_hWnd = ReportsHtmlHelp(hParent, HelpFile, HH_HELP_CONTEXT, IDH_AECC_REPORTS_CREATE_PVI_STATION_AND_CURVE_REPORT)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         End Try
@@ -285,7 +285,7 @@ Public Class frmAlinhamentoVertical
 
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         Try
             If Not ((e.KeyChar = Chr(Keys.Back)) Or _
                e.KeyChar >= "0" And e.KeyChar <= "9" Or _
@@ -378,12 +378,10 @@ Public Class frmAlinhamentoVertical
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Dim oItem As ListViewItem
         Dim RetVal As String
         Dim Prog As Long
-        Dim staInc As String
-        Dim staEnd As String
         Dim estIni, estFin As Double
         Dim oProfile As AeccProfile
 
@@ -450,11 +448,9 @@ Public Class frmAlinhamentoVertical
                             ' SubItems(3) and (4) hold the start and end stations because
                             ' SubItems(0) is the item's own text under the check column. These
                             ' texts include any edits copied in by the TextChanged handlers.
-                            staInc = valorEstacaV(oItem.SubItems(3).Text, oProfile)
-                            estIni = CDbl(staInc)
+                            estIni = CDbl(valorEstacaV(oItem.SubItems(3).Text, oProfile))
 
-                            staEnd = valorEstacaV(oItem.SubItems(4).Text, oProfile)
-                            estFin = CDbl(staEnd)
+                            estFin = CDbl(valorEstacaV(oItem.SubItems(4).Text, oProfile))
 
                             retAppend = ReportWriter.AppendReportAlinhamentoVertical(oProfile, _
                                                                             estIni, _
@@ -512,7 +508,7 @@ Public Class frmAlinhamentoVertical
         g_EndStation = valorEstacaV(EndStaEdit.Text, g_oProfile)
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Dim oSaveFileDialog As New SaveFileDialog
         Dim RetVal As DialogResult
         '

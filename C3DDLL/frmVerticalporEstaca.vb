@@ -132,7 +132,7 @@ Public Class frmVerticalporEstaca
             Dim sAlignName As String
             Dim sIncrement As String
 
-            count = count + CLng(oAlignment.Profiles.Count)
+            count = count + oAlignment.Profiles.Count
             ' Grows by every profile of the alignment, not just finished-ground ones, so cont can
             ' never pass the upper bound.
             ReDim Preserve g_profileArr(count)
@@ -172,7 +172,7 @@ Public Class frmVerticalporEstaca
 
         For Each oSite In DLLC3DDLLCommands.g_oAeccDb.Sites
             For Each oAlignment In oSite.Alignments
-                count = count + CLng(oAlignment.Profiles.Count)
+                count = count + oAlignment.Profiles.Count
                 ReDim Preserve g_profileArr(count)
                 For Each oProfile In oAlignment.Profiles
                     If oProfile.Type = AECC.AeccProfileType.aeccFinishedGround Then
@@ -250,7 +250,7 @@ Public Class frmVerticalporEstaca
 
             Dim sFileName As String
             sFileName = General.getReportsHelpFile()
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hwnd, sFileName, 15, 5790)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(hwnd, sFileName, General.HH_HELP_CONTEXT, General.IDH_AECC_REPORTS_CREATE_INCREMENTAL_STATIONING_REPORT_ALIGNMENTS)
 
         Catch ex As AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -327,7 +327,7 @@ Public Class frmVerticalporEstaca
                 Exit Sub
             End If
 
-            ' Writes the edited end station back into the end column. ExecuteButton_Click1 reads
+            ' Writes the edited end station back into the end column. ExecuteButton_Click reads
             ' the range from that column, not from the edit box.
             selectedPoint.SubItems.Item(4).Text = EndStaEdit.Text
 
@@ -336,7 +336,7 @@ Public Class frmVerticalporEstaca
         End Try
 
     End Sub
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
 
         Try
             ' Do not allow anything other than 0 - 9 and +(only once) in the Profile StartStaEdit
@@ -440,11 +440,9 @@ Public Class frmVerticalporEstaca
         End Try
 
     End Sub
-    Private Sub ExecuteButton_Click1(ByVal sender As Object, ByVal e As EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExecuteButton.Click
         Dim count As Integer
         Dim lvwItem As Windows.Forms.ListViewItem
-        Dim lastPointSta As String
-        Dim firstPointsta As String
         Dim errMsg As String
         Dim startPtSta As Double
         Dim endPtSta As Double
@@ -455,7 +453,7 @@ Public Class frmVerticalporEstaca
         Dim progressNumber As Single
         Dim i As Integer
 
-        Dim momenteToReturn As String
+        Dim retAppend As String
 
         Try
             ' Checked again because the dialog can stay open for some time between load and run.
@@ -521,20 +519,18 @@ Public Class frmVerticalporEstaca
                     ' profiles, so any slot past the last listed profile stays Nothing.
                     oProfile = g_profileArr(lvwItem.Index)
                     If Not oProfile Is Nothing Then
-                        firstPointsta = valorEstacaV(lvwItem.SubItems.Item(nStationStartIndex).Text, oProfile)
-                        startPtSta = firstPointsta
+                        startPtSta = valorEstacaV(lvwItem.SubItems.Item(nStationStartIndex).Text, oProfile)
 
-                        lastPointSta = valorEstacaV(lvwItem.SubItems.Item(nStationEndIndex).Text, oProfile)
-                        endPtSta = lastPointSta
+                        endPtSta = valorEstacaV(lvwItem.SubItems.Item(nStationEndIndex).Text, oProfile)
 
-                        momenteToReturn = ReportWriter.AppendReportVerticalPorEstaca(oProfile, startPtSta, endPtSta, g_reportFileName, lastPointRow)
+                        retAppend = ReportWriter.AppendReportVerticalPorEstaca(oProfile, startPtSta, endPtSta, g_reportFileName, lastPointRow)
 
                         ' A non-numeric return is an error message, and the report stops at that
                         ' profile.
-                        If IsNumeric(momenteToReturn) Then
-                            lastPointRow = Convert.ToInt32(momenteToReturn)
+                        If IsNumeric(retAppend) Then
+                            lastPointRow = Convert.ToInt32(retAppend)
                         Else
-                            MsgBox(momenteToReturn)
+                            MsgBox(retAppend)
                             Exit Sub
                         End If
 
@@ -582,7 +578,7 @@ Public Class frmVerticalporEstaca
         g_EndStation = valorEstacaV(EndStaEdit.Text, g_oProfile)
 
     End Sub
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             ' Get the file name ' 
             Dim dlgFileDlg As System.Windows.Forms.SaveFileDialog
@@ -636,14 +632,14 @@ Public Class frmVerticalporEstaca
     ''' </summary>
     Private Function valorEstacaV(ByVal valor As String, ByVal oProfile As AECC.AeccProfile) As String
         Dim final As String = ""
-        Dim incremento As String = ""
+        Dim StaQuebra As String = ""
         Dim Letra As String
         Dim regra As Integer = oProfile.Alignment.StationIndexIncrement
         Dim Soma As Double
         Dim i As Integer
         Dim sjuntar As Boolean
         Dim qtos As Integer
-        Dim incremento2 As Integer
+        Dim posMais As Integer
 
 
         Letra = ""
@@ -653,7 +649,7 @@ Public Class frmVerticalporEstaca
             Letra = Mid(valor, i, 1)
             If Letra = "+" Then
                 sjuntar = True
-                incremento2 = i + 1
+                posMais = i + 1
                 ' Moving the loop counter past the end stops the scan at the first "+", so any
                 ' later "+" stays inside the remainder.
                 i = qtos + 1
@@ -664,11 +660,11 @@ Public Class frmVerticalporEstaca
             End If
         Next
         If sjuntar = True Then
-            incremento = Mid(valor, incremento2, qtos - incremento2 + 1)
+            StaQuebra = Mid(valor, posMais, qtos - posMais + 1)
         End If
         ' Val reads only the leading numeric part and always uses "." as the decimal separator,
         ' whatever the regional settings.
-        Soma = Val(final) * regra + (Val(incremento))
+        Soma = Val(final) * regra + (Val(StaQuebra))
         valorEstacaV = Soma
         Return valorEstacaV
     End Function
