@@ -1024,7 +1024,7 @@ Friend Class NSTabela_ExtractData
         Dim E_FirstPVI As Double = 0
         Dim E_LastPVI As Double = 14
 
-        Dim EasterEggVPI As Integer = 0
+        Dim contadorPNV As Integer = 0
         For Each pvi As AeccProfilePVI In oBaseline.Profile.PVIs
             ' From here On Error Resume Next covers the rest of the procedure, so a failing PVI
             ' read skips only that statement.
@@ -1035,17 +1035,17 @@ Friend Class NSTabela_ExtractData
             ' Only the begin station is tested, so the PTV row is written even when the curve ends
             ' past the alignment end.
             If (curva.BeginStation >= oBaseline.Alignment.StartingStation And curva.BeginStation <= oBaseline.Alignment.EndingStation) Then
-                matrizPNV(EasterEggVPI, 0) = curva.BeginStation
-                matrizPNV(EasterEggVPI, 1) = Abrvs.pcv
-                EasterEggVPI = EasterEggVPI + 1
+                matrizPNV(contadorPNV, 0) = curva.BeginStation
+                matrizPNV(contadorPNV, 1) = Abrvs.pcv
+                contadorPNV = contadorPNV + 1
 
-                matrizPNV(EasterEggVPI, 0) = curva.EndStation
-                matrizPNV(EasterEggVPI, 1) = Abrvs.ptv
-                EasterEggVPI = EasterEggVPI + 1
+                matrizPNV(contadorPNV, 0) = curva.EndStation
+                matrizPNV(contadorPNV, 1) = Abrvs.ptv
+                contadorPNV = contadorPNV + 1
             End If
         Next
 
-        linhaPNV = EasterEggVPI
+        linhaPNV = contadorPNV
 
     End Sub
 
