@@ -31,7 +31,7 @@ Partial Friend Class ReportForm_NotasServico
     Private m_Corridors As New SortedDictionary(Of String, CCorridor)
     Private ctlCorridorListView As CtrlCorridorListView
     Private ctlStartStation As CtrlStationTextBox
-    Private ctlEndtStation As CtrlStationTextBox
+    Private ctlEndStation As CtrlStationTextBox
     Private ctlProgressBar As CtrlProgressBar
     Private ctlSaveReport As CtrlSaveReportFile
     Private ctlWidthEditBox As CtrlDistanceTextBox
@@ -139,10 +139,10 @@ ExitLabel:
         ctlProgressBar.Initialize(ProgressBar_Creating, GroupBox_Progress)
         ctlStartStation = New CtrlStationTextBox()
         ctlStartStation.Initialize(TextBox_StartStation)
-        ctlEndtStation = New CtrlStationTextBox()
-        ctlEndtStation.Initialize(TextBox_EndStation)
+        ctlEndStation = New CtrlStationTextBox()
+        ctlEndStation.Initialize(TextBox_EndStation)
         ctlCorridorListView = New CtrlCorridorListView()
-        ctlCorridorListView.Initialize(ListView_Corridors, ctlStartStation, ctlEndtStation)
+        ctlCorridorListView.Initialize(ListView_Corridors, ctlStartStation, ctlEndStation)
         ctlSaveReport = New CtrlSaveReportFile(TextBox_SaveReport, Button_Save)
         ctlWidthEditBox = New CtrlDistanceTextBox()
         ctlThicknessEditBox = New CtrlDistanceTextBox()
