@@ -1067,8 +1067,8 @@ Label_NullReturn:
             oEditor.WriteMessage("{0}{1}: {2}", vbCrLf, [Enum].GetName(profType, profItem), sAbbr)
         Next
 
-        Dim mysma As String
-        mysma = mySettings.GetAlignmentAbbreviation(Autodesk.Civil.Settings.AbbreviationAlignmentType.StartDirection)
+        Dim sStartDirectionAbbr As String
+        sStartDirectionAbbr = mySettings.GetAlignmentAbbreviation(Autodesk.Civil.Settings.AbbreviationAlignmentType.StartDirection)
 
 
     End Sub
