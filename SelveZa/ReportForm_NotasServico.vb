@@ -1061,8 +1061,8 @@ Label_NullReturn:
 
         Dim oProfAbbSettings As Autodesk.Civil.Settings.SettingsAbbreviationProfile = oDoc.Settings.DrawingSettings.AbbreviationsSettings.Profile
         Dim profType As System.Type = GetType(Autodesk.Civil.Settings.AbbreviationProfileType)
-        Dim leastValues As System.Array = [Enum].GetValues(profType)
-        For Each profItem As Autodesk.Civil.Settings.AbbreviationProfileType In leastValues
+        Dim profValues As System.Array = [Enum].GetValues(profType)
+        For Each profItem As Autodesk.Civil.Settings.AbbreviationProfileType In profValues
             Dim sAbbr As String = oProfAbbSettings.GetProfileAbbreviation(profItem)
             oEditor.WriteMessage("{0}{1}: {2}", vbCrLf, [Enum].GetName(profType, profItem), sAbbr)
         Next
