@@ -100,7 +100,7 @@ ExitLabel:
     End Function
 
 
-    Private Sub ReportForm_NSDesenho_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ReportForm_NotasServico_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' add corridors names to combo box
         For Each sCorridorName As String In m_Corridors.Keys
             Combo_Corridor.Items.Add(sCorridorName)
