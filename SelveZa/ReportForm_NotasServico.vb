@@ -797,7 +797,7 @@ Label_NullReturn:
         For Each sCodeName In oBaseLineInfo.mLinkCodesGroups.Keys
             ' True means the code has not been found yet. It stays True, and the code is dropped,
             ' unless some sample line station yields at least one calculated link with this code.
-            Dim bHasLink As Boolean = True
+            Dim bLinkMissing As Boolean = True
             '
             ' loop all sample lines and check if it has this link name
             For Each oSampleLine As AeccSampleLine In oSampleLineGroup.SampleLines
@@ -806,14 +806,14 @@ Label_NullReturn:
                 Try
                     Dim oLinks As AeccCalculatedLinks = oBaseline.Item(oSampleLine.Station).GetLinksByCode(sCodeName)
                     If (oLinks.Count > 0) Then
-                        bHasLink = False
+                        bLinkMissing = False
                         Exit For
                     End If
                 Catch ex As Exception
                 End Try
             Next
             '
-            If (bHasLink) Then
+            If (bLinkMissing) Then
                 oNewLinkCodesGroups.Remove(sCodeName)
             End If
         Next
