@@ -12,7 +12,7 @@ Friend Class CBaseline
     Public mObject As IAeccBaseline
     Public mSampleLineGroups As New SortedDictionary(Of String, CSampleLineGroup)
     Public mLinkCodesGroups As New SortedDictionary(Of String, CLinkCodes)
-    Public mIsLinkCodesFilterred As Boolean
+    Public mIsLinkCodesFiltered As Boolean
 End Class
 
 Friend Class CSampleLineGroup

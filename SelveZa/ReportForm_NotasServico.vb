@@ -370,7 +370,7 @@ Label_NullReturn:
 
         ' filter out all "link codes" that baseline does not include inside sample lines groups
 
-        If (Not oBaseLineInfo.mIsLinkCodesFilterred) Then
+        If (Not oBaseLineInfo.mIsLinkCodesFiltered) Then
             Dim oSampleLineGroup As CSampleLineGroup = oBaseLineInfo.mSampleLineGroups.Item(Combo_LineGroup.SelectedItem.ToString())
             FilterLinkCode(oBaseLineInfo, oSampleLineGroup)
         End If
@@ -819,7 +819,7 @@ Label_NullReturn:
         Next
         ' The flag makes the filter run once per baseline. Later picks of another sample line
         ' group reuse this narrowed set.
-        oBaseLineInfo.mIsLinkCodesFilterred = True : oBaseLineInfo.mLinkCodesGroups = oNewLinkCodesGroups
+        oBaseLineInfo.mIsLinkCodesFiltered = True : oBaseLineInfo.mLinkCodesGroups = oNewLinkCodesGroups
 
     End Sub
     Private Sub NSTabela()
