@@ -777,79 +777,79 @@ Friend Class NSTabela_ExtractData
                 Case AeccAlignmentEntityType.aeccArc
                     arco = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentArc)
                     novaEstaca.estacaD = arco.StartingStation
-                    novaEstaca.estacaIncial = arco.StartingStation
+                    novaEstaca.estacaInicial = arco.StartingStation
                     novaEstaca.estacaFinal = arco.EndEasting
                     novaEstaca.azimute = arco.StartDirection
                 Case AeccAlignmentEntityType.aeccCurveSpiralGroup
                     grupoCS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentCSGroup)
                     novaEstaca.estacaD = grupoCS.StartingStation
-                    novaEstaca.estacaIncial = grupoCS.StartingStation
+                    novaEstaca.estacaInicial = grupoCS.StartingStation
                     novaEstaca.estacaFinal = grupoCS.EndEasting
                     novaEstaca.azimute = grupoCS.ArcIn.StartDirection
                 Case AeccAlignmentEntityType.aeccCurveSpiralSpiralGroup
                     grupoCSS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentCSSGroup)
                     novaEstaca.estacaD = grupoCSS.StartingStation
-                    novaEstaca.estacaIncial = grupoCSS.StartingStation
+                    novaEstaca.estacaInicial = grupoCSS.StartingStation
                     novaEstaca.estacaFinal = grupoCSS.EndEasting
                     novaEstaca.azimute = grupoCSS.Arc.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiral
                     espiral = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSpiral)
                     novaEstaca.estacaD = espiral.StartingStation
-                    novaEstaca.estacaIncial = espiral.StartingStation
+                    novaEstaca.estacaInicial = espiral.StartingStation
                     novaEstaca.estacaFinal = espiral.EndEasting
                     novaEstaca.azimute = espiral.Direction
                 Case AeccAlignmentEntityType.aeccSpiralCurveGroup
                     grupoSC = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSCGroup)
                     novaEstaca.estacaD = grupoSC.StartingStation
-                    novaEstaca.estacaIncial = grupoSC.StartingStation
+                    novaEstaca.estacaInicial = grupoSC.StartingStation
                     novaEstaca.estacaFinal = grupoSC.EndEasting
                     novaEstaca.azimute = grupoSC.ArcOut.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralCurveSpiralCurveSpiralGroup
                     grupoSCSCS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSCSCSGroup)
                     novaEstaca.estacaD = grupoSCSCS.StartingStation
-                    novaEstaca.estacaIncial = grupoSCSCS.StartingStation
+                    novaEstaca.estacaInicial = grupoSCSCS.StartingStation
                     novaEstaca.estacaFinal = grupoSCSCS.EndEasting
                     novaEstaca.azimute = grupoSCSCS.Arc1.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup
                     grupoSCS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSCSGroup)
                     novaEstaca.estacaD = grupoSCS.StartingStation
-                    novaEstaca.estacaIncial = grupoSCS.StartingStation
+                    novaEstaca.estacaInicial = grupoSCS.StartingStation
                     novaEstaca.estacaFinal = grupoSCS.EndEasting
                     novaEstaca.azimute = grupoSCS.Arc.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralSpiralCurveGroup
                     grupoSSC = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSSCGroup)
                     novaEstaca.estacaD = grupoSSC.StartingStation
-                    novaEstaca.estacaIncial = grupoSSC.StartingStation
+                    novaEstaca.estacaInicial = grupoSSC.StartingStation
                     novaEstaca.estacaFinal = grupoSSC.EndEasting
                     novaEstaca.azimute = grupoSSC.Arc.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralSpiralGroup
                     grupoSS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSSGroup)
                     novaEstaca.estacaD = grupoSS.StartingStation
-                    novaEstaca.estacaIncial = grupoSS.StartingStation
+                    novaEstaca.estacaInicial = grupoSS.StartingStation
                     novaEstaca.estacaFinal = grupoSS.EndEasting
                     novaEstaca.azimute = grupoSS.Spiral1.Direction
                 Case AeccAlignmentEntityType.aeccSpiralCurveSpiralSpiralCurveSpiralGroup
                     grupoSCSSCS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSCSSCSGroup)
                     novaEstaca.estacaD = grupoSCSSCS.StartingStation
-                    novaEstaca.estacaIncial = grupoSCSSCS.StartingStation
+                    novaEstaca.estacaInicial = grupoSCSSCS.StartingStation
                     novaEstaca.estacaFinal = grupoSCSSCS.EndEasting
                     novaEstaca.azimute = grupoSCSSCS.Arc1.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralTangentGroup
                     grupoST = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSTGroup)
                     novaEstaca.estacaD = grupoST.StartingStation
-                    novaEstaca.estacaIncial = grupoST.StartingStation
+                    novaEstaca.estacaInicial = grupoST.StartingStation
                     novaEstaca.estacaFinal = grupoST.EndEasting
                     novaEstaca.azimute = grupoST.SpiralIn.Direction
                 Case AeccAlignmentEntityType.aeccSpiralTangentSpiralGroup
                     grupoSTS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSTSGroup)
                     novaEstaca.estacaD = grupoSTS.StartingStation
-                    novaEstaca.estacaIncial = grupoSTS.StartingStation
+                    novaEstaca.estacaInicial = grupoSTS.StartingStation
                     novaEstaca.estacaFinal = grupoSTS.EndEasting
                     novaEstaca.azimute = grupoSTS.SpiralIn.Direction
                 Case AeccAlignmentEntityType.aeccTangent
                     tangente = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentTangent)
                     novaEstaca.estacaD = tangente.StartingStation
-                    novaEstaca.estacaIncial = tangente.StartingStation
+                    novaEstaca.estacaInicial = tangente.StartingStation
                     novaEstaca.estacaFinal = tangente.EndEasting
                     novaEstaca.azimute = tangente.Direction
             End Select

@@ -72,7 +72,7 @@ End Class
 
 ''' <summary>A station with its point and direction on the alignment.</summary>
 Friend Class DadosEstaca
-    Public estacaD, estacaIncial, estacaFinal As Double
+    Public estacaD, estacaInicial, estacaFinal As Double
     Public estacaS As String
     Public azimute, norte, este As Double
     Public azimuteS, norteS, esteS As String
