@@ -205,24 +205,24 @@ Friend Class NSTabela_ExtractData
                 End If
             Next
 
-            Dim foundAligh As Boolean = False
+            Dim foundAlign As Boolean = False
 
             For r = 0 To (linhaPNV - 1) Step 1
                 If (Format(matrizPNV(r, 0), "0.000") = Format(slopeStakeInfo.Estaca, "0.000")) Then
                     slopeStakeInfo.PNVertical = (matrizPNV(r, 1)) 'verifica se é... PC, PCC, PI?
                     'encontramos um match para a estaca: se uma estaca for par, para que o algoritimo não encontre também
                     r = linhaPNV
-                    foundAligh = True
+                    foundAlign = True
                 End If
             Next
 
-            If (foundAligh = False) Then 'se não encontrou alinhamento na maior linha, tente por baixo
+            If (foundAlign = False) Then 'se não encontrou alinhamento na maior linha, tente por baixo
                 For r = 0 To (linhaPNV - 1) Step 1
                     If (Format(matrizPNV(r, 0), "0.000") = Format(slopeStakeInfo.Estaca, "0.000")) Then
                         slopeStakeInfo.PNVertical = (matrizPNV(r, 1)) 'verifica se é... PC, PCC, PI?
                         'encontramos um match para a estaca: se uma estaca for par, para que o algoritimo não encontre também
                         r = linhaPNV
-                        foundAligh = True
+                        foundAlign = True
                     End If
                 Next
             End If
