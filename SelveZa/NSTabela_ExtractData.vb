@@ -871,7 +871,7 @@ Friend Class NSTabela_ExtractData
                                                ByVal dPtEasting As Double, _
                                                ByVal eAngleType As StakeAngleType, _
                                                ByVal OccupiedPt As AeccPoint, _
-                                               ByVal BacksigntPt As AeccPoint) As String
+                                               ByVal BacksightPt As AeccPoint) As String
         Dim sInfo As String
         Dim sAngle As String
         If eAngleType = StakeAngleType.DIRECTION Then
@@ -881,7 +881,7 @@ Friend Class NSTabela_ExtractData
         Else
             Dim dAngle As Double = Calc3PointAngle(OccupiedPt.Northing, OccupiedPt.Easting, _
                                                    dPtNorthing, dPtEasting, _
-                                                   BacksigntPt.Northing, BacksigntPt.Easting, eAngleType)
+                                                   BacksightPt.Northing, BacksightPt.Easting, eAngleType)
             sAngle = FormatAngleSettings(dAngle)
         End If
         sInfo = sAngle
