@@ -294,8 +294,8 @@ Friend Class NSTabela_ExtractData
                         codeLink = calcPoint.CorridorCodes(0)
                     End If
 
-                    Dim currectPD As New Slope_PointData
-                    currectPD.Fill(codeLink, currentOffset, currentElevation, "")
+                    Dim currentPD As New Slope_PointData
+                    currentPD.Fill(codeLink, currentOffset, currentElevation, "")
 
                     ' Negative offsets go left under their absolute rounded value; zero and
                     ' positive offsets go right. Both sides are therefore keyed by distance from
@@ -304,53 +304,53 @@ Friend Class NSTabela_ExtractData
 
                         ' The first point at a given rounded offset is kept. A later point at the
                         ' same offset only fills in a code when the kept point has none.
-                        If Not (slopeStakeInfo.LeftDatas.ContainsKey(Math.Abs(currectPD.mOffsetRounded))) Then
+                        If Not (slopeStakeInfo.LeftDatas.ContainsKey(Math.Abs(currentPD.mOffsetRounded))) Then
 
                             'Adiciona a nova informacao de offset e elevacao 
-                            slopeStakeInfo.LeftDatas.Add(Math.Abs(currectPD.mOffsetRounded), currectPD)
+                            slopeStakeInfo.LeftDatas.Add(Math.Abs(currentPD.mOffsetRounded), currentPD)
 
                             'store all corridor links
-                            If Not leftCorridorLinks.Contains(currectPD.mCodes) Then
+                            If Not leftCorridorLinks.Contains(currentPD.mCodes) Then
 
                                 'Adiciona o codigo da faixa
-                                leftCorridorLinks.Add(currectPD.mCodes)
-                                leftCorridorData.Add(currectPD.mOffsetValue)
+                                leftCorridorLinks.Add(currentPD.mCodes)
+                                leftCorridorData.Add(currentPD.mOffsetValue)
                             Else
-                                Dim foundIndex As Integer = leftCorridorLinks.LastIndexOf(currectPD.mCodes)
+                                Dim foundIndex As Integer = leftCorridorLinks.LastIndexOf(currentPD.mCodes)
 
                                 'check which is more distance from center
-                                If (currectPD.mOffsetValue < leftCorridorData(foundIndex)) Then
-                                    leftCorridorData(foundIndex) = currectPD.mOffsetValue
+                                If (currentPD.mOffsetValue < leftCorridorData(foundIndex)) Then
+                                    leftCorridorData(foundIndex) = currentPD.mOffsetValue
                                 End If
                             End If
 
-                        ElseIf (currectPD.mCodes <> "") Then
-                            Dim updatePointData As Slope_PointData = slopeStakeInfo.LeftDatas(Math.Abs(currectPD.mOffsetRounded))
+                        ElseIf (currentPD.mCodes <> "") Then
+                            Dim updatePointData As Slope_PointData = slopeStakeInfo.LeftDatas(Math.Abs(currentPD.mOffsetRounded))
 
                             If (updatePointData.mCodes = "") Then
-                                updatePointData.mCodes = currectPD.mCodes
+                                updatePointData.mCodes = currentPD.mCodes
                             End If
                         End If
                     Else
 
-                        If Not (slopeStakeInfo.RightDatas.ContainsKey(currectPD.mOffsetRounded)) Then
-                            slopeStakeInfo.RightDatas.Add(currectPD.mOffsetRounded, currectPD)
-                            If Not rightCorridorLinks.Contains(currectPD.mCodes) Then
-                                rightCorridorLinks.Add(currectPD.mCodes)
-                                rightCorridorData.Add(currectPD.mOffsetValue)
+                        If Not (slopeStakeInfo.RightDatas.ContainsKey(currentPD.mOffsetRounded)) Then
+                            slopeStakeInfo.RightDatas.Add(currentPD.mOffsetRounded, currentPD)
+                            If Not rightCorridorLinks.Contains(currentPD.mCodes) Then
+                                rightCorridorLinks.Add(currentPD.mCodes)
+                                rightCorridorData.Add(currentPD.mOffsetValue)
                             Else
-                                Dim foundIndex As Integer = rightCorridorLinks.LastIndexOf(currectPD.mCodes)
+                                Dim foundIndex As Integer = rightCorridorLinks.LastIndexOf(currentPD.mCodes)
 
                                 'check which is more distance from center
-                                If (currectPD.mOffsetValue > rightCorridorData(foundIndex)) Then
-                                    rightCorridorData(foundIndex) = currectPD.mOffsetValue
+                                If (currentPD.mOffsetValue > rightCorridorData(foundIndex)) Then
+                                    rightCorridorData(foundIndex) = currentPD.mOffsetValue
                                 End If
                             End If
 
-                        ElseIf (currectPD.mCodes <> "") Then
-                            Dim updatePointData As Slope_PointData = slopeStakeInfo.RightDatas(currectPD.mOffsetRounded)
+                        ElseIf (currentPD.mCodes <> "") Then
+                            Dim updatePointData As Slope_PointData = slopeStakeInfo.RightDatas(currentPD.mOffsetRounded)
                             If (updatePointData.mCodes = "") Then
-                                updatePointData.mCodes = currectPD.mCodes
+                                updatePointData.mCodes = currentPD.mCodes
                             End If
                         End If
 
