@@ -970,7 +970,7 @@ Label_NullReturn:
             End If
         Next
         'pega o varPTfinal e deixa numerico para poder realizar a conversao de double para string
-        'pois o valor esta sendo passado como double para ieiftexto e ai eh realizado esse calculo
+        'pois o valor esta sendo passado como double para formataEstacaExibe e ai eh realizado esse calculo
         'antes do primeiro '+' todos os numeros sao inteiros,
         'desde que '+' nao esteja na primeira posicao
         If varPTfinal <> " " Then
