@@ -872,7 +872,6 @@ Friend Class NSTabela_ExtractData
                                                ByVal eAngleType As StakeAngleType, _
                                                ByVal OccupiedPt As AeccPoint, _
                                                ByVal BacksightPt As AeccPoint) As String
-        Dim sInfo As String
         Dim sAngle As String
         If eAngleType = StakeAngleType.DIRECTION Then
             Dim dDirection As Double = ReportUtilities.CalcDirRad(OccupiedPt.Northing, OccupiedPt.Easting, dPtNorthing, dPtEasting)
@@ -884,8 +883,7 @@ Friend Class NSTabela_ExtractData
                                                    BacksightPt.Northing, BacksightPt.Easting, eAngleType)
             sAngle = FormatAngleSettings(dAngle)
         End If
-        sInfo = sAngle
-        Return sInfo
+        Return sAngle
     End Function
 
     Public Shared Function Calc3PointAngle(ByVal oNorth As Double, ByVal oEast As Double, _
