@@ -941,7 +941,7 @@ Label_NullReturn:
         ' Keeps the characters before the first decimal separator and parses them: "61.725" gives
         ' 61, and a whole quotient such as "62" is parsed entire.
         Dim tamanho As Integer
-        Dim tst, varPTfinal As String
+        Dim varPTfinal As String
         Dim i As Integer
         'zera as variaveis
         varPTfinal = ""
@@ -974,8 +974,7 @@ Label_NullReturn:
         'antes do primeiro '+' todos os numeros sao inteiros,
         'desde que '+' nao esteja na primeira posicao
         If varPTfinal <> " " Then
-            tst = varPTfinal
-            pegaInteiro = Integer.Parse(tst) 'retorna o valor final para a funcao
+            pegaInteiro = Integer.Parse(varPTfinal) 'retorna o valor final para a funcao
         Else
             pegaInteiro = 0
         End If
