@@ -271,8 +271,7 @@ Friend Class NSTabela_ExtractData
             Next
 
 
-            Dim listLinks As Autodesk.AECC.Interop.Roadway.AeccCalculatedLinks = listLink
-            For Each listLink2 As Autodesk.AECC.Interop.Roadway.AeccCalculatedLink In listLinks
+            For Each listLink2 As Autodesk.AECC.Interop.Roadway.AeccCalculatedLink In listLink
                 Dim calcPoints As Autodesk.AECC.Interop.Roadway.AeccCalculatedPoints = listLink2.CalculatedPoints
 
                 For Each calcPoint As Autodesk.AECC.Interop.Roadway.AeccCalculatedPoint In calcPoints
