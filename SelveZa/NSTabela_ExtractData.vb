@@ -271,8 +271,8 @@ Friend Class NSTabela_ExtractData
             Next
 
 
-            For Each listLink2 As Autodesk.AECC.Interop.Roadway.AeccCalculatedLink In listLink
-                Dim calcPoints As Autodesk.AECC.Interop.Roadway.AeccCalculatedPoints = listLink2.CalculatedPoints
+            For Each calcLink As Autodesk.AECC.Interop.Roadway.AeccCalculatedLink In listLink
+                Dim calcPoints As Autodesk.AECC.Interop.Roadway.AeccCalculatedPoints = calcLink.CalculatedPoints
 
                 For Each calcPoint As Autodesk.AECC.Interop.Roadway.AeccCalculatedPoint In calcPoints
 
