@@ -505,8 +505,7 @@ Friend Class NSTabela_ExtractData
                 ' fields it had.
                 If (oAlignment.PointLocationEx(station, 0, oDistanceTolerance, eastingLocated, northingLocated, locatedDirAngle) = AeccAlignmentReturnValue.aeccOK) Then
 
-                    Dim oStation As String = ReportUtilities.GetStationStringWithDerived(oAlignment, station)
-                    estacaDados.estacaS = oStation
+                    estacaDados.estacaS = ReportUtilities.GetStationStringWithDerived(oAlignment, station)
                     estacaDados.norteS = FormatCoordSettings(northingLocated)
                     estacaDados.esteS = FormatCoordSettings(eastingLocated)
                     ' π/2 − angle converts an angle counterclockwise from east into an azimuth
