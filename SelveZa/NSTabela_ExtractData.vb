@@ -489,9 +489,9 @@ Friend Class NSTabela_ExtractData
 
 
     Public Shared Function ExtractAzimutes(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double) As Boolean
-        Dim oDistanceSettings As AeccSettingsStation = DLLC3DDLLApp.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
+        Dim oStationSettings As AeccSettingsStation = DLLC3DDLLApp.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
         ' The tolerance is 10 to the minus station precision, so precision 2 gives 0.01.
-        Dim oDistanceTolerance As Double = Math.Pow(10, (0 - oDistanceSettings.Precision.Value))
+        Dim oDistanceTolerance As Double = Math.Pow(10, (0 - oStationSettings.Precision.Value))
 
         For Each estacaDados As DadosEstaca In listaEstacasDados
 
