@@ -103,7 +103,7 @@ Friend Class NSTabela_ExtractData
         Else
             ' 250 counted steps over 100 bar steps gives 3, and PerformStep then fires every
             ' fourth point because the counter runs 0 to 3 before resetting.
-            mStepsToControl = Math.Ceiling(CDbl(mTotalLines) / steps)
+            mStepsToControl = Math.Ceiling(mTotalLines / steps)
         End If
 
         Dim oDistanceSettings As IAeccSettingsDistance = _
