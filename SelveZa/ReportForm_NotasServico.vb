@@ -922,7 +922,7 @@ Label_NullReturn:
             parte2D = Format(Convert.ToDouble(formataValor - (Val(parte1I) * indexIncrement)), "#0.000") 'forca a conversao para double para colocar a o ponto
 
         ElseIf valorP3 < 1 Then
-            parte2D = Format(Convert.ToDouble(valorP3), "#0.000")
+            parte2D = Format(valorP3, "#0.000")
         Else
             parte2D = "0.000"
         End If
