@@ -103,7 +103,7 @@ Friend Class NSTabela_ExtractData
         Else
             ' 250 counted steps over 100 bar steps gives 3, and PerformStep then fires every
             ' fourth point because the counter runs 0 to 3 before resetting.
-            mStepsToControl = Math.Ceiling(CDbl(mTotalLines) / steps)
+            mStepsToControl = Math.Ceiling(mTotalLines / steps)
         End If
 
         Dim oDistanceSettings As IAeccSettingsDistance = _
@@ -205,24 +205,24 @@ Friend Class NSTabela_ExtractData
                 End If
             Next
 
-            Dim foundAligh As Boolean = False
+            Dim foundAlign As Boolean = False
 
             For r = 0 To (linhaPNV - 1) Step 1
                 If (Format(matrizPNV(r, 0), "0.000") = Format(slopeStakeInfo.Estaca, "0.000")) Then
                     slopeStakeInfo.PNVertical = (matrizPNV(r, 1)) 'verifica se é... PC, PCC, PI?
                     'encontramos um match para a estaca: se uma estaca for par, para que o algoritimo não encontre também
                     r = linhaPNV
-                    foundAligh = True
+                    foundAlign = True
                 End If
             Next
 
-            If (foundAligh = False) Then 'se não encontrou alinhamento na maior linha, tente por baixo
+            If (foundAlign = False) Then 'se não encontrou alinhamento na maior linha, tente por baixo
                 For r = 0 To (linhaPNV - 1) Step 1
                     If (Format(matrizPNV(r, 0), "0.000") = Format(slopeStakeInfo.Estaca, "0.000")) Then
                         slopeStakeInfo.PNVertical = (matrizPNV(r, 1)) 'verifica se é... PC, PCC, PI?
                         'encontramos um match para a estaca: se uma estaca for par, para que o algoritimo não encontre também
                         r = linhaPNV
-                        foundAligh = True
+                        foundAlign = True
                     End If
                 Next
             End If
@@ -271,9 +271,8 @@ Friend Class NSTabela_ExtractData
             Next
 
 
-            Dim listLinks As Autodesk.AECC.Interop.Roadway.AeccCalculatedLinks = listLink
-            For Each listLink2 As Autodesk.AECC.Interop.Roadway.AeccCalculatedLink In listLinks
-                Dim calcPoints As Autodesk.AECC.Interop.Roadway.AeccCalculatedPoints = listLink2.CalculatedPoints
+            For Each calcLink As Autodesk.AECC.Interop.Roadway.AeccCalculatedLink In listLink
+                Dim calcPoints As Autodesk.AECC.Interop.Roadway.AeccCalculatedPoints = calcLink.CalculatedPoints
 
                 For Each calcPoint As Autodesk.AECC.Interop.Roadway.AeccCalculatedPoint In calcPoints
 
@@ -294,8 +293,8 @@ Friend Class NSTabela_ExtractData
                         codeLink = calcPoint.CorridorCodes(0)
                     End If
 
-                    Dim currectPD As New Slope_PointData
-                    currectPD.Fill(codeLink, currentOffset, currentElevation, "")
+                    Dim currentPD As New Slope_PointData
+                    currentPD.Fill(codeLink, currentOffset, currentElevation, "")
 
                     ' Negative offsets go left under their absolute rounded value; zero and
                     ' positive offsets go right. Both sides are therefore keyed by distance from
@@ -304,53 +303,53 @@ Friend Class NSTabela_ExtractData
 
                         ' The first point at a given rounded offset is kept. A later point at the
                         ' same offset only fills in a code when the kept point has none.
-                        If Not (slopeStakeInfo.LeftDatas.ContainsKey(Math.Abs(currectPD.mOffsetRounded))) Then
+                        If Not (slopeStakeInfo.LeftDatas.ContainsKey(Math.Abs(currentPD.mOffsetRounded))) Then
 
                             'Adiciona a nova informacao de offset e elevacao 
-                            slopeStakeInfo.LeftDatas.Add(Math.Abs(currectPD.mOffsetRounded), currectPD)
+                            slopeStakeInfo.LeftDatas.Add(Math.Abs(currentPD.mOffsetRounded), currentPD)
 
                             'store all corridor links
-                            If Not leftCorridorLinks.Contains(currectPD.mCodes) Then
+                            If Not leftCorridorLinks.Contains(currentPD.mCodes) Then
 
                                 'Adiciona o codigo da faixa
-                                leftCorridorLinks.Add(currectPD.mCodes)
-                                leftCorridorData.Add(currectPD.mOffsetValue)
+                                leftCorridorLinks.Add(currentPD.mCodes)
+                                leftCorridorData.Add(currentPD.mOffsetValue)
                             Else
-                                Dim foundIndex As Integer = leftCorridorLinks.LastIndexOf(currectPD.mCodes)
+                                Dim foundIndex As Integer = leftCorridorLinks.LastIndexOf(currentPD.mCodes)
 
                                 'check which is more distance from center
-                                If (currectPD.mOffsetValue < leftCorridorData(foundIndex)) Then
-                                    leftCorridorData(foundIndex) = currectPD.mOffsetValue
+                                If (currentPD.mOffsetValue < leftCorridorData(foundIndex)) Then
+                                    leftCorridorData(foundIndex) = currentPD.mOffsetValue
                                 End If
                             End If
 
-                        ElseIf (currectPD.mCodes <> "") Then
-                            Dim updatePointData As Slope_PointData = slopeStakeInfo.LeftDatas(Math.Abs(currectPD.mOffsetRounded))
+                        ElseIf (currentPD.mCodes <> "") Then
+                            Dim updatePointData As Slope_PointData = slopeStakeInfo.LeftDatas(Math.Abs(currentPD.mOffsetRounded))
 
                             If (updatePointData.mCodes = "") Then
-                                updatePointData.mCodes = currectPD.mCodes
+                                updatePointData.mCodes = currentPD.mCodes
                             End If
                         End If
                     Else
 
-                        If Not (slopeStakeInfo.RightDatas.ContainsKey(currectPD.mOffsetRounded)) Then
-                            slopeStakeInfo.RightDatas.Add(currectPD.mOffsetRounded, currectPD)
-                            If Not rightCorridorLinks.Contains(currectPD.mCodes) Then
-                                rightCorridorLinks.Add(currectPD.mCodes)
-                                rightCorridorData.Add(currectPD.mOffsetValue)
+                        If Not (slopeStakeInfo.RightDatas.ContainsKey(currentPD.mOffsetRounded)) Then
+                            slopeStakeInfo.RightDatas.Add(currentPD.mOffsetRounded, currentPD)
+                            If Not rightCorridorLinks.Contains(currentPD.mCodes) Then
+                                rightCorridorLinks.Add(currentPD.mCodes)
+                                rightCorridorData.Add(currentPD.mOffsetValue)
                             Else
-                                Dim foundIndex As Integer = rightCorridorLinks.LastIndexOf(currectPD.mCodes)
+                                Dim foundIndex As Integer = rightCorridorLinks.LastIndexOf(currentPD.mCodes)
 
                                 'check which is more distance from center
-                                If (currectPD.mOffsetValue > rightCorridorData(foundIndex)) Then
-                                    rightCorridorData(foundIndex) = currectPD.mOffsetValue
+                                If (currentPD.mOffsetValue > rightCorridorData(foundIndex)) Then
+                                    rightCorridorData(foundIndex) = currentPD.mOffsetValue
                                 End If
                             End If
 
-                        ElseIf (currectPD.mCodes <> "") Then
-                            Dim updatePointData As Slope_PointData = slopeStakeInfo.RightDatas(currectPD.mOffsetRounded)
+                        ElseIf (currentPD.mCodes <> "") Then
+                            Dim updatePointData As Slope_PointData = slopeStakeInfo.RightDatas(currentPD.mOffsetRounded)
                             If (updatePointData.mCodes = "") Then
-                                updatePointData.mCodes = currectPD.mCodes
+                                updatePointData.mCodes = currentPD.mCodes
                             End If
                         End If
 
@@ -490,9 +489,9 @@ Friend Class NSTabela_ExtractData
 
 
     Public Shared Function ExtractAzimutes(ByVal oAlignment As AeccAlignment, ByVal stationStart As Double, ByVal stationEnd As Double) As Boolean
-        Dim oDistanceSettings As AeccSettingsStation = DLLC3DDLLApp.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
+        Dim oStationSettings As AeccSettingsStation = DLLC3DDLLApp.AeccXDatabase.Settings.AlignmentSettings.AmbientSettings.StationSettings
         ' The tolerance is 10 to the minus station precision, so precision 2 gives 0.01.
-        Dim oDistanceTolerance As Double = Math.Pow(10, (0 - oDistanceSettings.Precision.Value))
+        Dim oDistanceTolerance As Double = Math.Pow(10, (0 - oStationSettings.Precision.Value))
 
         For Each estacaDados As DadosEstaca In listaEstacasDados
 
@@ -506,8 +505,7 @@ Friend Class NSTabela_ExtractData
                 ' fields it had.
                 If (oAlignment.PointLocationEx(station, 0, oDistanceTolerance, eastingLocated, northingLocated, locatedDirAngle) = AeccAlignmentReturnValue.aeccOK) Then
 
-                    Dim oStation As String = ReportUtilities.GetStationStringWithDerived(oAlignment, station)
-                    estacaDados.estacaS = oStation
+                    estacaDados.estacaS = ReportUtilities.GetStationStringWithDerived(oAlignment, station)
                     estacaDados.norteS = FormatCoordSettings(northingLocated)
                     estacaDados.esteS = FormatCoordSettings(eastingLocated)
                     ' π/2 − angle converts an angle counterclockwise from east into an azimuth
@@ -777,79 +775,79 @@ Friend Class NSTabela_ExtractData
                 Case AeccAlignmentEntityType.aeccArc
                     arco = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentArc)
                     novaEstaca.estacaD = arco.StartingStation
-                    novaEstaca.estacaIncial = arco.StartingStation
+                    novaEstaca.estacaInicial = arco.StartingStation
                     novaEstaca.estacaFinal = arco.EndEasting
                     novaEstaca.azimute = arco.StartDirection
                 Case AeccAlignmentEntityType.aeccCurveSpiralGroup
                     grupoCS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentCSGroup)
                     novaEstaca.estacaD = grupoCS.StartingStation
-                    novaEstaca.estacaIncial = grupoCS.StartingStation
+                    novaEstaca.estacaInicial = grupoCS.StartingStation
                     novaEstaca.estacaFinal = grupoCS.EndEasting
                     novaEstaca.azimute = grupoCS.ArcIn.StartDirection
                 Case AeccAlignmentEntityType.aeccCurveSpiralSpiralGroup
                     grupoCSS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentCSSGroup)
                     novaEstaca.estacaD = grupoCSS.StartingStation
-                    novaEstaca.estacaIncial = grupoCSS.StartingStation
+                    novaEstaca.estacaInicial = grupoCSS.StartingStation
                     novaEstaca.estacaFinal = grupoCSS.EndEasting
                     novaEstaca.azimute = grupoCSS.Arc.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiral
                     espiral = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSpiral)
                     novaEstaca.estacaD = espiral.StartingStation
-                    novaEstaca.estacaIncial = espiral.StartingStation
+                    novaEstaca.estacaInicial = espiral.StartingStation
                     novaEstaca.estacaFinal = espiral.EndEasting
                     novaEstaca.azimute = espiral.Direction
                 Case AeccAlignmentEntityType.aeccSpiralCurveGroup
                     grupoSC = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSCGroup)
                     novaEstaca.estacaD = grupoSC.StartingStation
-                    novaEstaca.estacaIncial = grupoSC.StartingStation
+                    novaEstaca.estacaInicial = grupoSC.StartingStation
                     novaEstaca.estacaFinal = grupoSC.EndEasting
                     novaEstaca.azimute = grupoSC.ArcOut.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralCurveSpiralCurveSpiralGroup
                     grupoSCSCS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSCSCSGroup)
                     novaEstaca.estacaD = grupoSCSCS.StartingStation
-                    novaEstaca.estacaIncial = grupoSCSCS.StartingStation
+                    novaEstaca.estacaInicial = grupoSCSCS.StartingStation
                     novaEstaca.estacaFinal = grupoSCSCS.EndEasting
                     novaEstaca.azimute = grupoSCSCS.Arc1.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralCurveSpiralGroup
                     grupoSCS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSCSGroup)
                     novaEstaca.estacaD = grupoSCS.StartingStation
-                    novaEstaca.estacaIncial = grupoSCS.StartingStation
+                    novaEstaca.estacaInicial = grupoSCS.StartingStation
                     novaEstaca.estacaFinal = grupoSCS.EndEasting
                     novaEstaca.azimute = grupoSCS.Arc.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralSpiralCurveGroup
                     grupoSSC = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSSCGroup)
                     novaEstaca.estacaD = grupoSSC.StartingStation
-                    novaEstaca.estacaIncial = grupoSSC.StartingStation
+                    novaEstaca.estacaInicial = grupoSSC.StartingStation
                     novaEstaca.estacaFinal = grupoSSC.EndEasting
                     novaEstaca.azimute = grupoSSC.Arc.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralSpiralGroup
                     grupoSS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSSGroup)
                     novaEstaca.estacaD = grupoSS.StartingStation
-                    novaEstaca.estacaIncial = grupoSS.StartingStation
+                    novaEstaca.estacaInicial = grupoSS.StartingStation
                     novaEstaca.estacaFinal = grupoSS.EndEasting
                     novaEstaca.azimute = grupoSS.Spiral1.Direction
                 Case AeccAlignmentEntityType.aeccSpiralCurveSpiralSpiralCurveSpiralGroup
                     grupoSCSSCS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSCSSCSGroup)
                     novaEstaca.estacaD = grupoSCSSCS.StartingStation
-                    novaEstaca.estacaIncial = grupoSCSSCS.StartingStation
+                    novaEstaca.estacaInicial = grupoSCSSCS.StartingStation
                     novaEstaca.estacaFinal = grupoSCSSCS.EndEasting
                     novaEstaca.azimute = grupoSCSSCS.Arc1.StartDirection
                 Case AeccAlignmentEntityType.aeccSpiralTangentGroup
                     grupoST = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSTGroup)
                     novaEstaca.estacaD = grupoST.StartingStation
-                    novaEstaca.estacaIncial = grupoST.StartingStation
+                    novaEstaca.estacaInicial = grupoST.StartingStation
                     novaEstaca.estacaFinal = grupoST.EndEasting
                     novaEstaca.azimute = grupoST.SpiralIn.Direction
                 Case AeccAlignmentEntityType.aeccSpiralTangentSpiralGroup
                     grupoSTS = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentSTSGroup)
                     novaEstaca.estacaD = grupoSTS.StartingStation
-                    novaEstaca.estacaIncial = grupoSTS.StartingStation
+                    novaEstaca.estacaInicial = grupoSTS.StartingStation
                     novaEstaca.estacaFinal = grupoSTS.EndEasting
                     novaEstaca.azimute = grupoSTS.SpiralIn.Direction
                 Case AeccAlignmentEntityType.aeccTangent
                     tangente = CType(oBaseline.Alignment.Entities.Item(indice), AeccAlignmentTangent)
                     novaEstaca.estacaD = tangente.StartingStation
-                    novaEstaca.estacaIncial = tangente.StartingStation
+                    novaEstaca.estacaInicial = tangente.StartingStation
                     novaEstaca.estacaFinal = tangente.EndEasting
                     novaEstaca.azimute = tangente.Direction
             End Select
@@ -871,8 +869,7 @@ Friend Class NSTabela_ExtractData
                                                ByVal dPtEasting As Double, _
                                                ByVal eAngleType As StakeAngleType, _
                                                ByVal OccupiedPt As AeccPoint, _
-                                               ByVal BacksigntPt As AeccPoint) As String
-        Dim sInfo As String
+                                               ByVal BacksightPt As AeccPoint) As String
         Dim sAngle As String
         If eAngleType = StakeAngleType.DIRECTION Then
             Dim dDirection As Double = ReportUtilities.CalcDirRad(OccupiedPt.Northing, OccupiedPt.Easting, dPtNorthing, dPtEasting)
@@ -881,11 +878,10 @@ Friend Class NSTabela_ExtractData
         Else
             Dim dAngle As Double = Calc3PointAngle(OccupiedPt.Northing, OccupiedPt.Easting, _
                                                    dPtNorthing, dPtEasting, _
-                                                   BacksigntPt.Northing, BacksigntPt.Easting, eAngleType)
+                                                   BacksightPt.Northing, BacksightPt.Easting, eAngleType)
             sAngle = FormatAngleSettings(dAngle)
         End If
-        sInfo = sAngle
-        Return sInfo
+        Return sAngle
     End Function
 
     Public Shared Function Calc3PointAngle(ByVal oNorth As Double, ByVal oEast As Double, _
@@ -1024,7 +1020,7 @@ Friend Class NSTabela_ExtractData
         Dim E_FirstPVI As Double = 0
         Dim E_LastPVI As Double = 14
 
-        Dim EasterEggVPI As Integer = 0
+        Dim contadorPNV As Integer = 0
         For Each pvi As AeccProfilePVI In oBaseline.Profile.PVIs
             ' From here On Error Resume Next covers the rest of the procedure, so a failing PVI
             ' read skips only that statement.
@@ -1035,17 +1031,17 @@ Friend Class NSTabela_ExtractData
             ' Only the begin station is tested, so the PTV row is written even when the curve ends
             ' past the alignment end.
             If (curva.BeginStation >= oBaseline.Alignment.StartingStation And curva.BeginStation <= oBaseline.Alignment.EndingStation) Then
-                matrizPNV(EasterEggVPI, 0) = curva.BeginStation
-                matrizPNV(EasterEggVPI, 1) = Abrvs.pcv
-                EasterEggVPI = EasterEggVPI + 1
+                matrizPNV(contadorPNV, 0) = curva.BeginStation
+                matrizPNV(contadorPNV, 1) = Abrvs.pcv
+                contadorPNV = contadorPNV + 1
 
-                matrizPNV(EasterEggVPI, 0) = curva.EndStation
-                matrizPNV(EasterEggVPI, 1) = Abrvs.ptv
-                EasterEggVPI = EasterEggVPI + 1
+                matrizPNV(contadorPNV, 0) = curva.EndStation
+                matrizPNV(contadorPNV, 1) = Abrvs.ptv
+                contadorPNV = contadorPNV + 1
             End If
         Next
 
-        linhaPNV = EasterEggVPI
+        linhaPNV = contadorPNV
 
     End Sub
 

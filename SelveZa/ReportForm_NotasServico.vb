@@ -31,7 +31,7 @@ Partial Friend Class ReportForm_NotasServico
     Private m_Corridors As New SortedDictionary(Of String, CCorridor)
     Private ctlCorridorListView As CtrlCorridorListView
     Private ctlStartStation As CtrlStationTextBox
-    Private ctlEndtStation As CtrlStationTextBox
+    Private ctlEndStation As CtrlStationTextBox
     Private ctlProgressBar As CtrlProgressBar
     Private ctlSaveReport As CtrlSaveReportFile
     Private ctlWidthEditBox As CtrlDistanceTextBox
@@ -100,7 +100,7 @@ ExitLabel:
     End Function
 
 
-    Private Sub ReportForm_NSDesenho_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ReportForm_NotasServico_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' add corridors names to combo box
         For Each sCorridorName As String In m_Corridors.Keys
             Combo_Corridor.Items.Add(sCorridorName)
@@ -139,10 +139,10 @@ ExitLabel:
         ctlProgressBar.Initialize(ProgressBar_Creating, GroupBox_Progress)
         ctlStartStation = New CtrlStationTextBox()
         ctlStartStation.Initialize(TextBox_StartStation)
-        ctlEndtStation = New CtrlStationTextBox()
-        ctlEndtStation.Initialize(TextBox_EndStation)
+        ctlEndStation = New CtrlStationTextBox()
+        ctlEndStation.Initialize(TextBox_EndStation)
         ctlCorridorListView = New CtrlCorridorListView()
-        ctlCorridorListView.Initialize(ListView_Corridors, ctlStartStation, ctlEndtStation)
+        ctlCorridorListView.Initialize(ListView_Corridors, ctlStartStation, ctlEndStation)
         ctlSaveReport = New CtrlSaveReportFile(TextBox_SaveReport, Button_Save)
         ctlWidthEditBox = New CtrlDistanceTextBox()
         ctlThicknessEditBox = New CtrlDistanceTextBox()
@@ -370,7 +370,7 @@ Label_NullReturn:
 
         ' filter out all "link codes" that baseline does not include inside sample lines groups
 
-        If (Not oBaseLineInfo.mIsLinkCodesFilterred) Then
+        If (Not oBaseLineInfo.mIsLinkCodesFiltered) Then
             Dim oSampleLineGroup As CSampleLineGroup = oBaseLineInfo.mSampleLineGroups.Item(Combo_LineGroup.SelectedItem.ToString())
             FilterLinkCode(oBaseLineInfo, oSampleLineGroup)
         End If
@@ -797,7 +797,7 @@ Label_NullReturn:
         For Each sCodeName In oBaseLineInfo.mLinkCodesGroups.Keys
             ' True means the code has not been found yet. It stays True, and the code is dropped,
             ' unless some sample line station yields at least one calculated link with this code.
-            Dim bHasLink As Boolean = True
+            Dim bLinkMissing As Boolean = True
             '
             ' loop all sample lines and check if it has this link name
             For Each oSampleLine As AeccSampleLine In oSampleLineGroup.SampleLines
@@ -806,20 +806,20 @@ Label_NullReturn:
                 Try
                     Dim oLinks As AeccCalculatedLinks = oBaseline.Item(oSampleLine.Station).GetLinksByCode(sCodeName)
                     If (oLinks.Count > 0) Then
-                        bHasLink = False
+                        bLinkMissing = False
                         Exit For
                     End If
                 Catch ex As Exception
                 End Try
             Next
             '
-            If (bHasLink) Then
+            If (bLinkMissing) Then
                 oNewLinkCodesGroups.Remove(sCodeName)
             End If
         Next
         ' The flag makes the filter run once per baseline. Later picks of another sample line
         ' group reuse this narrowed set.
-        oBaseLineInfo.mIsLinkCodesFilterred = True : oBaseLineInfo.mLinkCodesGroups = oNewLinkCodesGroups
+        oBaseLineInfo.mIsLinkCodesFiltered = True : oBaseLineInfo.mLinkCodesGroups = oNewLinkCodesGroups
 
     End Sub
     Private Sub NSTabela()
@@ -922,7 +922,7 @@ Label_NullReturn:
             parte2D = Format(Convert.ToDouble(formataValor - (Val(parte1I) * indexIncrement)), "#0.000") 'forca a conversao para double para colocar a o ponto
 
         ElseIf valorP3 < 1 Then
-            parte2D = Format(Convert.ToDouble(valorP3), "#0.000")
+            parte2D = Format(valorP3, "#0.000")
         Else
             parte2D = "0.000"
         End If
@@ -941,7 +941,7 @@ Label_NullReturn:
         ' Keeps the characters before the first decimal separator and parses them: "61.725" gives
         ' 61, and a whole quotient such as "62" is parsed entire.
         Dim tamanho As Integer
-        Dim tst, varPTfinal As String
+        Dim varPTfinal As String
         Dim i As Integer
         'zera as variaveis
         varPTfinal = ""
@@ -970,12 +970,11 @@ Label_NullReturn:
             End If
         Next
         'pega o varPTfinal e deixa numerico para poder realizar a conversao de double para string
-        'pois o valor esta sendo passado como double para ieiftexto e ai eh realizado esse calculo
+        'pois o valor esta sendo passado como double para formataEstacaExibe e ai eh realizado esse calculo
         'antes do primeiro '+' todos os numeros sao inteiros,
         'desde que '+' nao esteja na primeira posicao
         If varPTfinal <> " " Then
-            tst = varPTfinal
-            pegaInteiro = Integer.Parse(tst) 'retorna o valor final para a funcao
+            pegaInteiro = Integer.Parse(varPTfinal) 'retorna o valor final para a funcao
         Else
             pegaInteiro = 0
         End If
@@ -1061,14 +1060,14 @@ Label_NullReturn:
 
         Dim oProfAbbSettings As Autodesk.Civil.Settings.SettingsAbbreviationProfile = oDoc.Settings.DrawingSettings.AbbreviationsSettings.Profile
         Dim profType As System.Type = GetType(Autodesk.Civil.Settings.AbbreviationProfileType)
-        Dim leastValues As System.Array = [Enum].GetValues(profType)
-        For Each profItem As Autodesk.Civil.Settings.AbbreviationProfileType In leastValues
+        Dim profValues As System.Array = [Enum].GetValues(profType)
+        For Each profItem As Autodesk.Civil.Settings.AbbreviationProfileType In profValues
             Dim sAbbr As String = oProfAbbSettings.GetProfileAbbreviation(profItem)
             oEditor.WriteMessage("{0}{1}: {2}", vbCrLf, [Enum].GetName(profType, profItem), sAbbr)
         Next
 
-        Dim mysma As String
-        mysma = mySettings.GetAlignmentAbbreviation(Autodesk.Civil.Settings.AbbreviationAlignmentType.StartDirection)
+        Dim sStartDirectionAbbr As String
+        sStartDirectionAbbr = mySettings.GetAlignmentAbbreviation(Autodesk.Civil.Settings.AbbreviationAlignmentType.StartDirection)
 
 
     End Sub
