@@ -586,7 +586,7 @@ Friend Class NSTabela_ExtractData
 
             Next
 
-            endInfo = GetEndColumInfo(last2PointData.mOffsetValue, _
+            endInfo = GetEndColumnInfo(last2PointData.mOffsetValue, _
                                       last2PointData.mElevationValue, _
                                       lastPointData.mOffsetValue, _
                                       lastPointData.mElevationValue)
@@ -625,7 +625,7 @@ Friend Class NSTabela_ExtractData
 
             lastPointData.mSlope = ""
 
-            endInfo = GetEndColumInfo(last2PointData.mOffsetValue, _
+            endInfo = GetEndColumnInfo(last2PointData.mOffsetValue, _
                                       last2PointData.mElevationValue, _
                                       lastPointData.mOffsetValue, _
                                       lastPointData.mElevationValue)
@@ -668,7 +668,7 @@ Friend Class NSTabela_ExtractData
         Return slopeData
     End Function
 
-    Private Shared Function GetEndColumInfo(ByVal last2Off As Double, _
+    Private Shared Function GetEndColumnInfo(ByVal last2Off As Double, _
                                             ByVal last2Elev As Double, _
                                             ByVal lastOff As Double, _
                                             ByVal lastElev As Double) As Slope_EndInfo

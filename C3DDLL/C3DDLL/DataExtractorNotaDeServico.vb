@@ -46,7 +46,7 @@ Module DataExtractorNotaDeServico
     Public Const nLastIndex As Integer = 7
 
     ''' <summary>
-    ''' Slots of each ponto array: the left and right offset dictionaries, then the GetEndColumInfo
+    ''' Slots of each ponto array: the left and right offset dictionaries, then the GetEndColumnInfo
     ''' results.
     ''' </summary>
     Public Const nLeftIndex As Integer = 0
@@ -55,7 +55,7 @@ Module DataExtractorNotaDeServico
     Public Const nRightEndIndex As Integer = 3
 
     ''' <summary>
-    ''' Slots of the per-point arrays. GetEndColumInfo reuses the first three for its C/F, @ and
+    ''' Slots of the per-point arrays. GetEndColumnInfo reuses the first three for its C/F, @ and
     ''' slope text.
     ''' </summary>
     Public Const nCodeIndex As Integer = 0
@@ -1120,8 +1120,8 @@ proximaSampleline:
 
                     ' The end info uses the last two points of each sorted walk. With only one
                     ' point on a side, the older pair still holds what the collection loop left.
-                    ponto(nLeftEndIndex) = GetEndColumInfo(last2Off, last2Elev, lastOff, lastElev)
-                    ponto(nRightEndIndex) = GetEndColumInfo(last2OffRight, last2ElevRight, lastOffRight, lastElevRight)
+                    ponto(nLeftEndIndex) = GetEndColumnInfo(last2Off, last2Elev, lastOff, lastElev)
+                    ponto(nRightEndIndex) = GetEndColumnInfo(last2OffRight, last2ElevRight, lastOffRight, lastElevRight)
                     ponto(nLeftIndex) = oKeysLeft
                     ponto(nRightIndex) = oKeysRight
 
@@ -1169,7 +1169,7 @@ proximaSampleline:
         End If
     End Function
 
-    Private Function GetEndColumInfo(ByVal last2Off As Double, ByVal last2Elev As Double, _
+    Private Function GetEndColumnInfo(ByVal last2Off As Double, ByVal last2Elev As Double, _
                                      ByVal lastOff As Double, ByVal lastElev As Double)
         Dim val As Double
         Dim colData(2) As Object
@@ -1183,7 +1183,7 @@ proximaSampleline:
 
         colData(nOffsetIndex) = "@" & Format(Math.Abs(lastOff - last2Off), "0.00")
         colData(nElevIndex) = GetSlopeData(lastOff, last2Off, lastElev, last2Elev)
-        GetEndColumInfo = colData
+        GetEndColumnInfo = colData
     End Function
 
     ''' <summary>
@@ -1349,8 +1349,8 @@ proximaSampleline:
                     lastKey = myKey
                 Next
 
-                ponto(nLeftEndIndex) = GetEndColumInfo(last2Off, last2Elev, lastOff, lastElev)
-                ponto(nRightEndIndex) = GetEndColumInfo(last2OffRight, last2ElevRight, lastOffRight, lastElevRight)
+                ponto(nLeftEndIndex) = GetEndColumnInfo(last2Off, last2Elev, lastOff, lastElev)
+                ponto(nRightEndIndex) = GetEndColumnInfo(last2OffRight, last2ElevRight, lastOffRight, lastElevRight)
 
                 ponto(nLeftIndex) = oKeysLeft
                 ponto(nRightIndex) = oKeysRight
