@@ -34,7 +34,7 @@ Public Class frmAlinhamentoHorizontal
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmAlinhamentoHorizontal_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             Dim oDoc, sDocName As String
             Dim oDb As Database

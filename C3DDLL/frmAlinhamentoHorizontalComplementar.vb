@@ -50,7 +50,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmAlinhamentoHorizontalComplementar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             Dim msg As String
             msg = Util.ChecaHardLock()

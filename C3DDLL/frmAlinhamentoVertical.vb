@@ -37,7 +37,7 @@ Public Class frmAlinhamentoVertical
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAlinhamentoVertical_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Dim db As Autodesk.AutoCAD.DatabaseServices.Database
             Dim doc As ap.Document

@@ -54,7 +54,7 @@ Public Class frmHorizontalporEstaca
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+    Private Sub frmHorizontalporEstaca_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         Try
             Dim HardLockStr As String
             ' An empty string means the hardware key check passed. Any other text is shown and the

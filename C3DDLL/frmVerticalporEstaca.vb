@@ -47,7 +47,7 @@ Public Class frmVerticalporEstaca
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub frmVerticalporEstaca_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Dim errCode As String
         Dim profileArr As Object
         Dim acadDb As Autodesk.AutoCAD.DatabaseServices.Database
